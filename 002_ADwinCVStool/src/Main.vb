@@ -152,7 +152,7 @@ Module Main
     Private Const err_GE0407_AdwincLibSystemProcessorNotFound As String = ": error GE0407: "
     Private Const err_GE0408_AdwincLinkerErrorParserNotFound As String = ": error GE0408: "
     Private Const err_GE0409_ADwinCLibCommonIncludesNotFound As String = ": error GE0409: "
-    Private Const err_GE0410_ADwinCLibCommonSourcesNotFound As String = ": error GE04010: "
+    Private Const err_GE0410_ADwinCLibCommonSourcesNotFound As String = ": error GE0410: "
 
     'CreateListOfAllDatas_WhichHAveToBeCompiled
     Private Const err_GE0501_NoProcessH As String = ": error GE0501: "
@@ -261,10 +261,10 @@ Module Main
             ' section whether commands get the "@" prefix.
             LoadRegistryETCSettings()
             Get_InformationsOutOfArgs(args, ProjectDatas)
-            ' Runs in every mode, so ADwinC_Settings.xml must exist even for access. The system
-            ' and processor read here drive both the makefile and the name of the file that is
-            ' loaded.
-            Get_ADwinXmlSettings(xmlSettings, ProjectDatas)
+            ' Runs in every mode but Dbg, which has no project path, so ADwinC_Settings.xml must
+            ' exist even for access. The system and processor read here drive both the makefile
+            ' and the name of the file that is loaded.
+            If ProjectDatas.m_Mode <> cProjectDatas.eMode.Debug Then Get_ADwinXmlSettings(xmlSettings, ProjectDatas)
 
             Select Case ProjectDatas.m_Mode
                 Case cProjectDatas.eMode.GenerateMakefile
@@ -1133,13 +1133,13 @@ Module Main
         'Lib parts check
         If System_C_Exists = False Then Throw New _
             Exception(My.Application.Info.Title & err_GE0801_NoSystem &
-                                                    """" & IO.Path.Combine(MakefileDatas.m_ADwinC_Lib_Common, Name_System_C) & """ does not exist!")
+                                                    """" & IO.Path.Combine(MakefileDatas.m_ADwinC_Lib_Common_Sources, Name_System_C) & """ does not exist!")
         If Process_All_S_Exists = False Then Throw New _
             Exception(My.Application.Info.Title & err_GE0802_NoProcessAll &
-                                                    """" & IO.Path.Combine(MakefileDatas.m_ADwinC_Lib_Common, Name_ProcessAll_S) & """ does not exist!")
+                                                    """" & IO.Path.Combine(MakefileDatas.m_ADwinC_Lib_Common_Sources, Name_ProcessAll_S) & """ does not exist!")
         If SystemFunctions_C_Exists = False Then Throw New _
             Exception(My.Application.Info.Title & err_GE0803_NoSystemFunctions &
-                                                    """" & IO.Path.Combine(MakefileDatas.m_ADwinC_Lib_Common, Name_SystemFunctions_C) & """ does not exist!")
+                                                    """" & IO.Path.Combine(MakefileDatas.m_ADwinC_Lib_Common_Sources, Name_SystemFunctions_C) & """ does not exist!")
         If ADwinWrapper_O_Exists = False Then Throw New _
             Exception(My.Application.Info.Title & err_GE0805_NoAdwinWrapper &
                                                     """" & IO.Path.Combine(MakefileDatas.m_ADwinC_Lib_System, Name_ADwin_Wrapper_O.Replace("<System_Processor>", MakefileDatas.m_Suffix_SystemProcessor)) & """ does not exist!")
@@ -1275,15 +1275,15 @@ Module Main
 
         ' The first m_C_Datas.Count entries of m_List_DataPathsForLinker are the objects compiled
         ' from m_C_Datas, added in the same order. They are rewritten into the build folder by
-        ' cutting at the last backslash, so "...\build\main.o" becomes "$(BUILD_DIR)\main.o".
+        ' cutting at the last backslash or slash, so "...\build\main.o" becomes "$(BUILD_DIR)\main.o".
         ' Later entries are prebuilt library paths and are quoted unchanged. A linker entry added
         ' without its m_C_Datas partner shifts this alignment.
         For i = 0 To MakefileDatas.m_List_DataPathsForLinker.Count - 1
             If Not i > MakefileDatas.m_C_Datas.Count - 1 Then
                 If i < MakefileDatas.m_List_DataPathsForLinker.Count - 1 Then
-                    suffix = String.Concat(suffix, """$(BUILD_DIR)", MakefileDatas.m_List_DataPathsForLinker.Item(i).Remove(0, MakefileDatas.m_List_DataPathsForLinker.Item(i).LastIndexOf("\")), """ ")
+                    suffix = String.Concat(suffix, """$(BUILD_DIR)", MakefileDatas.m_List_DataPathsForLinker.Item(i).Remove(0, MakefileDatas.m_List_DataPathsForLinker.Item(i).LastIndexOfAny("\/")), """ ")
                 Else
-                    suffix = String.Concat(suffix, """$(BUILD_DIR)", MakefileDatas.m_List_DataPathsForLinker.Item(i).Remove(0, MakefileDatas.m_List_DataPathsForLinker.Item(i).LastIndexOf("\")), """")
+                    suffix = String.Concat(suffix, """$(BUILD_DIR)", MakefileDatas.m_List_DataPathsForLinker.Item(i).Remove(0, MakefileDatas.m_List_DataPathsForLinker.Item(i).LastIndexOfAny("\/")), """")
                 End If
             Else
                 If i < MakefileDatas.m_List_DataPathsForLinker.Count - 1 Then
@@ -1746,7 +1746,7 @@ Module Main
 
                 Case Line.ToUpper.StartsWith("<DEVICENO>")
                     Value = Line.ToUpper.Replace("<DEVICENO>", "").Replace("</DEVICENO>", "").Trim
-                    If Not Regex.IsMatch(Value, "^[0-9]+") Then
+                    If Not Regex.IsMatch(Value, "^[0-9]+$") Then
                         Throw New Exception(My.Application.Info.Title & err_AC0104_WrongFormatDeviceNumber &
                                             """DEVICENO"" may only contain numbers! Check """ & IO.Path.Combine(ProjectDatas.m_Path_Project, Name_ADwinSettings) & """!")
                     End If

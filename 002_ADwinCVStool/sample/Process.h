@@ -1,0 +1,2 @@
+/* Header of the sample process. */
+#include "ProcessConfig.h"
