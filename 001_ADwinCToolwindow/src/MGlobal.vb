@@ -134,9 +134,11 @@ Module MGlobal
     ''' The order matters here. dte2 must be set before the event objects are taken from it.
     ''' Assigning the WithEvents fields is what connects the Handles methods below.
     ''' Refresh_Hashtable needs pathADwinCLib, so it runs after Load_Registry_BTL_Directory.
+    ''' The settings load first, once Package is set, since Refresh_Hashtable reads the system.
     ''' </summary>
     Public Sub Autoload()
 
+        Einstellungen.Load_Settings()
         ADwin.Driver.ADwinSystem.Language = ADwin.Driver.ADwinSystem.LanguageId.ENGLISCH
         dte2 = Package.GetGlobalService(GetType(DTE))
 
@@ -157,7 +159,7 @@ Module MGlobal
     End Sub
     Private Sub Load_Registry_ETC_Settings()
 
-        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\GarreNia\ADwin\ETC")
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Jäger Meßtechnik GmbH\ADwin\ETC")
         If (Not (key Is Nothing)) Then
             ' The comparison ignores case. A missing value reads as "" and leaves the flag False.
             ADwinSuperUser = CType(key.GetValue("User", ""), String).ToUpper = "ADWINSUPER"
@@ -166,7 +168,7 @@ Module MGlobal
     End Sub
 
     Private Sub Load_Registry_BTL_Directory()
-        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\GarreNia\ADwin\Directory")
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Jäger Meßtechnik GmbH\ADwin\Directory")
         If (Not (key Is Nothing)) Then
 
             ' If BTL is missing, the path becomes the relative "ADwinC". For example, BTL "<root>"
@@ -472,7 +474,7 @@ Module MGlobal
     Public Sub CompilerPfade_Lesen()
         Dim regKey As Microsoft.Win32.RegistryKey
 
-        regKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\GarreNia\\ADwin")
+        regKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Jäger Meßtechnik GmbH\\ADwin")
 
         If Not regKey Is Nothing Then
 

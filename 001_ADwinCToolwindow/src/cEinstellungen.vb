@@ -57,9 +57,8 @@ Public Class cEinstellungen
         Processor = eProcessor.T12
         DeviceNo = 1
         DoNotAccessTheDevice = False
-        ' Defaults are set before loading. They stay in effect when the store has no "ADwinC"
-        ' collection or when a read fails.
-        Load_Settings()
+        ' These defaults stay in effect when the store has no "ADwinC" collection or when a read
+        ' fails. MGlobal.Autoload loads the settings once MGlobal.Package is set.
     End Sub
     Sub Write_Settings_to_XML(Datei As String)
         Try

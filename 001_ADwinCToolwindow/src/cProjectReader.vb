@@ -116,11 +116,12 @@ Public Class cProjectReader
         Dim nodes As XmlNodeList = root.GetElementsByTagName("NMakePreprocessorDefinitions")
         If nodes.Count = 0 Then Exit Sub
 
-        Dim changed As Boolean = False
+        Dim edited As Boolean = False
         For Each node As XmlNode In nodes
+            Dim changed As Boolean = False
             ' Contains matches substrings, so a longer definition that includes the directive
-            ' also counts. When this exits, nothing is saved.
-            If node.InnerText.Contains(systemProcessorDirective) Then Exit Sub
+            ' also counts, and that node is left as it is.
+            If node.InnerText.Contains(systemProcessorDirective) Then Continue For
 
             Select Case True
                 Case node.InnerText.Contains("__SYSTEM_PROCESSOR__")
@@ -138,9 +139,11 @@ Public Class cProjectReader
             End Select
 
             If Not changed Then node.InnerText = node.InnerText & ";" & systemProcessorDirective
+            edited = True
         Next
 
-        doc.Save(fileName)
+        ' A file whose nodes all hold the directive already is not written again.
+        If edited Then doc.Save(fileName)
     End Sub
 
     ''' <summary>
