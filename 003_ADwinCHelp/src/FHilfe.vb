@@ -58,7 +58,7 @@ Public Class FHilfe
 
     Private Sub HelpHistoryAusRegistryLesen()
         Dim Reg As New ClassReg
-        Reg.OpenForRead("Software\Pelrolin Meßtechnik GmbH\ADwin\ETC")
+        Reg.OpenForRead("Software\Jäger Meßtechnik GmbH\ADwin\ETC")
         ' The registry value HelpDebug defaults to False and switches the history display.
         UcBrowser1.HelpHistoryOnOFF(Reg.getValue("HelpDebug", False))
         Reg.close()
@@ -75,11 +75,11 @@ Public Class FHilfe
         If HilfeInfo Is Nothing Then
             Me.TC.setDoubleBufferTrue()
             HilfeInfo = New classHilfeInfo
+            AddHandler UcBrowser1.Navigating, AddressOf WB_Navigating
         End If
         ' The file is only reloaded when the name changes. After a failed load the name is reset
         ' to "", so the next call retries.
         If Aktuelle_Hilfedatei <> Hilfedatei Then
-            AddHandler UcBrowser1.Navigating, AddressOf WB_Navigating
             Aktuelle_Hilfedatei = Hilfedatei
 
             UcSuche1.Suchergebnisse_Loeschen()

@@ -747,7 +747,7 @@ Public Class classHilfeInfo
                         Dim b As String() = Zeile.Split("="c)
                         If b.GetLength(0) = 2 Then
                             Dim Found As Boolean = False
-                            Dim EinsprungName As String = b(0).ToLower
+                            Dim EinsprungName As String = New cInfos.cEinsprungInfo(b(0), 0, "").Name
                             For Each e As cInfos.cEinsprungInfo In Info.EinsprungInfo
                                 If e.Name = EinsprungName Then
                                     e.Datei = b(1)

@@ -124,7 +124,6 @@ Public Class ucBefehle
         ' Pinout pages and pages not registered in any tab are cancelled here; the latter are
         ' passed to doNavigate for the same window.
         If Me.Pinbelegung(e.Url) Then
-            Me.Pinbelegung(e.Url)
             e.Cancel = True
         Else
             If Me.Seite_Suchen(Seite) = False Then
