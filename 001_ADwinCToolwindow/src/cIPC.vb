@@ -12,7 +12,7 @@ Public Class cIPC
     Private IPC_Compiler As IPC_ADwinCHelp.IPC_ADwinCHelp.eADwinCompiler = CType(0, IPC_ADwinCHelp.IPC_ADwinCHelp.eADwinCompiler)
     Private IPC_ID As String = ""
     Public IPC_version_Server As String
-    Private IPC_ADwin_Server As New IPC_ADwinC.IPC_ADwinC
+    Private WithEvents IPC_ADwin_Server As New IPC_ADwinC.IPC_ADwinC
     Private IPC_ADwin_ObjRef As System.Runtime.Remoting.ObjRef
 
     Public Sub HilfeProgrammStarten()
@@ -42,7 +42,7 @@ Public Class cIPC
     End Sub
 
     Public Sub New(ByVal package As Microsoft.VisualStudio.Shell.AsyncPackage)
-        IPC_ID = package.ApplicationRegistryRoot.Handle.ToString
+        IPC_ID = Process.GetCurrentProcess.Id.ToString
         ' Wir packen die ID vom visual studio fenster in die Remoting URI, damit sich die programme nicht gegenseitig ansprechen!!
         IPC_ADwinC_Help_Server = CType(Activator.GetObject(GetType(IPC_ADwinCHelp.IPC_ADwinCHelp), "ipc://IPC_ADwinC_Help" & IPC_ID & "/Compiler_to_ADwinCHelp"), IPC_ADwinCHelp.IPC_ADwinCHelp)
         ' The Boolean result of Init_Server is ignored here.
@@ -73,6 +73,19 @@ Public Class cIPC
                 End Try
             End While
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The help program's IPC_Open_Example arrives on a remoting thread; the example opens in a new
+    ''' text editor on the IDE's main thread. Parameter (the example's anchor name) is not used.
+    ''' </summary>
+    Private Sub IPC_ADwin_Server_Open_Example(ByVal Text As String, ByVal Parameter As String) Handles IPC_ADwin_Server.Open_Example
+        Microsoft.VisualStudio.Shell.ThreadHelper.JoinableTaskFactory.Run(
+            Async Function()
+                Await Microsoft.VisualStudio.Shell.ThreadHelper.JoinableTaskFactory.SwitchToMainThreadAsync()
+                Dim Doc As EnvDTE.TextDocument = CType(dte2.ItemOperations.NewFile("General\Text File").Document.Object("TextDocument"), EnvDTE.TextDocument)
+                Doc.StartPoint.CreateEditPoint.Insert(Text)
+            End Function)
     End Sub
 
     Public Sub IPC_Hilfe_Beenden()

@@ -56,10 +56,10 @@ Public Class cLogData
     ''' Returns the driver error number on failure and -1 on success. The snapshot is only queued
     ''' here; decoding happens in InterpretHeader.
     ''' </summary>
-    Public Shared Function ReadData() As Integer
+    Public Shared Function ReadData(ByVal ADw As Driver.ADwinSystem) As Integer
         Dim neu As Int64()
         Try
-            neu = MGlobal.myADwin.Datas(248).GetAsInt64(0)
+            neu = ADw.Datas(248).GetAsInt64(0)
         Catch e As Driver.ADwinSystemException
             Return e.ErrorNumber
         End Try
@@ -68,7 +68,10 @@ Public Class cLogData
         Return -1
     End Function
 
-    Public Shared Sub InterpretHeader(toolwindow As twOutputControl)
+    ''' <summary>
+    ''' SetADwinState is the print window's state setter (twOutputControl.SetADwinState).
+    ''' </summary>
+    Public Shared Sub InterpretHeader(SetADwinState As Action(Of ADwinState))
         ' Clearing the flag tells the poller the queue is drained.
         If readLogs.Count = 0 Then
             newIntLog = False
@@ -110,7 +113,7 @@ Public Class cLogData
                     bytesWritten = 0
                     bufferOverflow = False
                     newStart = True
-                    toolwindow.SetADwinState(twOutputControl.ADwinState.Running)
+                    SetADwinState(ADwinState.Running)
                 End If
                 processRunning = True
             Case 2
@@ -121,7 +124,7 @@ Public Class cLogData
                     Return
                 Else
                     processRunning = False
-                    toolwindow.SetADwinState(twOutputControl.ADwinState.Booted)
+                    SetADwinState(ADwinState.Booted)
                 End If
             Case Else
                 Return

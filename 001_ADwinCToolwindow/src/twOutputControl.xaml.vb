@@ -16,6 +16,16 @@ Imports Microsoft.VisualStudio.PlatformUI
 
 Imports EnvDTE80
 
+''' <summary>
+''' The values are ordered, and code compares them with "&gt;=" and as Booleans, so NotBooted
+''' must stay 0. It stands outside twOutputControl so that cLogData names no WPF type.
+''' </summary>
+Public Enum ADwinState
+    NotBooted = 0
+    Booted = 1
+    Running = 3
+End Enum
+
 Partial Public Class twOutputControl
 
 #Region "Attributes"
@@ -173,16 +183,6 @@ Partial Public Class twOutputControl
 #End Region
 
 #Region "Settings"
-    ''' <summary>
-    ''' The values are ordered, and code compares them with "&gt;=" and as Booleans, so NotBooted
-    ''' must stay 0.
-    ''' </summary>
-    Public Enum ADwinState
-        NotBooted = 0
-        Booted = 1
-        Running = 3
-    End Enum
-
     Public Sub SetADwinState(value As ADwinState)
         State = value
     End Sub
@@ -285,6 +285,7 @@ Partial Public Class twOutputControl
                 If Not channelOutput.ContainsKey(log.Key) Then AddChannel(log.Key)
 
                 Dim lastLines() As String = channelOutput(log.Key).GetLines
+                newUiLogs = newUiLogs - log.Value.Count
 
                 If channelOutput(log.Key).isCleared Then
                     channelOutput(log.Key).isCleared = False
@@ -298,7 +299,6 @@ Partial Public Class twOutputControl
                 ' first 20 are removed.
                 If log.Value.Count > maxNumberLogs Then log.Value.RemoveRange(0, log.Value.Count - maxNumberLogs)
                 channelOutput(log.Key).SetLines(log.Value.ToArray)
-                newUiLogs = newUiLogs - log.Value.Count
 
                 uiLogs(log.Key).Clear()
 
@@ -331,7 +331,7 @@ Partial Public Class twOutputControl
         ' going. A result of 1 or more also ends it.
         While (errCode < 1) AndAlso State
             Thread.Sleep(cLogData.readDataSleep)
-            errCode = cLogData.ReadData()
+            errCode = cLogData.ReadData(myADwin)
         End While
 
         e.Result = errCode
@@ -351,7 +351,7 @@ Partial Public Class twOutputControl
         ' newIntLog is set.
         While State >= ADwinState.Booted
 
-            cLogData.InterpretHeader(Me)
+            cLogData.InterpretHeader(AddressOf SetADwinState)
             While Not cLogData.newIntLog
                 Thread.Sleep(100)
             End While
