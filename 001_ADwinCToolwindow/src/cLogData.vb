@@ -194,7 +194,8 @@ Public Class cLogData
             'Length enthält normalweise die gleichen werte wie Write
             'falls zwischen bei read und write jedoch ein segmentwechsel (n-C) liegt liest der converter weiter als write steht
             'den maximalen wert gibt der converter für die position des endmarkers aus
-            temp.LoopValue.Invoke(temp.Read, temp.Length, structureLog, logsStr)
+            ' Read at the end marker (the last stretch ended there) decodes only the start.
+            If temp.Read < temp.Length Then temp.LoopValue.Invoke(temp.Read, temp.Length, structureLog, logsStr)
             temp.LoopValue.Invoke(startRead, temp.Write, structureLog, logsStr)
         Else
             temp.LoopValue.Invoke(temp.Read, temp.Write, structureLog, logsStr)
@@ -239,6 +240,9 @@ Public Class cLogData
                     logs(-1).Add((str.ToString()))
                     str.Clear()
                 End If
+                ' The next header lies at stop or beyond (possibly past the buffer's end): this
+                ' stretch is done.
+                If i + 15 >= [stop] Then Exit Do
                 proc = values(i + 1)
                 key = values(i + 2)
                 timer = BitConverter.ToInt64(values, i + 3)

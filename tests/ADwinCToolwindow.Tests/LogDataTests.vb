@@ -92,6 +92,16 @@ Public Class LogDataTests
     End Sub
 
     <Fact>
+    Public Sub A_buffer_filled_to_its_last_byte_wraps_to_the_start()
+        Dim Lang As New String("x"c, 473)
+        Schnappschuss(1, 0, 512, 512, 24, Rec(1, 0, Lang))
+        Assert.Equal({"[0]" & Lang}, Zeilen()(-1))
+
+        Schnappschuss(1, 0, 40, 512, 24, Rec(1, 0, "C"))
+        Assert.Equal({"[0]C"}, Zeilen()(-1))
+    End Sub
+
+    <Fact>
     Public Sub Value_records_go_to_their_channel_and_skip_unprinted_fields()
         ' Flag 233: key 1, channel 1, timer, process 3, integer 77. Flag 2: key 2, channel 0, Single 2.
         Dim R1 As New List(Of Byte) From {233, 3}
