@@ -262,7 +262,7 @@ Partial Public Class twOutputControl
 #Region "Ui Update Logs"
     Private Sub Ui_T_Tick(sender As Object, e As EventArgs)
 
-        lblOverflow.Visibility = If(cLogData.bufferOverflow, Windows.Visibility.Visible, Windows.Visibility.Hidden)
+        lblOverflow.Visibility = If(cLogData.bufferOverflow, System.Windows.Visibility.Visible, System.Windows.Visibility.Hidden)
 
         ' The flag is reset on the UI thread before clearing, so a new start empties the channels
         ' once. They are added again as logs arrive.
@@ -472,7 +472,7 @@ Partial Public Class twOutputControl
             cLogData.bufferOverflow = False
             ' Hidden at once rather than on the next tick, which would also hide it now that the
             ' flag is reset.
-            lblOverflow.Visibility = Windows.Visibility.Hidden
+            lblOverflow.Visibility = System.Windows.Visibility.Hidden
         End If
     End Sub
 #End Region
