@@ -27,6 +27,31 @@ Public Class BuildTests
     End Sub
 
     <Fact>
+    Public Sub The_function_lists_of_the_chosen_system_fill_the_help_table()
+        Dim Ordner As String = Path.Combine(Path.GetTempPath(), "ADwinC.Tests." & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(Ordner, "X_T121"))
+        File.WriteAllText(Path.Combine(Ordner, "X_T121", "ADwin_X_T121.xml"),
+            "<FunctionInfo><SystemFunctions><string>Sleep</string></SystemFunctions><LibFunctions><string>ADC_Read</string></LibFunctions></FunctionInfo>")
+        MGlobal.pathADwinCLib = Ordner
+        MGlobal.Einstellungen.System = cEinstellungen.eSystem.ADwinX
+        MGlobal.Einstellungen.Processor = cEinstellungen.eProcessor.T121
+        Try
+            MGlobal.Refresh_Hashtable()
+            Assert.Equal(2, MGlobal.HelpHastable.Count)
+            Assert.False(MGlobal.HelpHastable("Sleep"))
+            Assert.True(MGlobal.HelpHastable("ADC_Read"))
+
+            MGlobal.Einstellungen.System = cEinstellungen.eSystem.ProII
+            MGlobal.Einstellungen.Processor = cEinstellungen.eProcessor.T12
+            MGlobal.Refresh_Hashtable()
+            Assert.Equal(0, MGlobal.HelpHastable.Count)
+        Finally
+            MGlobal.pathADwinCLib = ""
+            Directory.Delete(Ordner, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub The_version_comes_from_the_manifest_beside_the_extension()
         Dim Ziel As String = Path.Combine(Path.GetDirectoryName(GetType(cProjectReader).Assembly.Location), "extension.vsixmanifest")
         If Not File.Exists(Ziel) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "extension.vsixmanifest"), Ziel)
