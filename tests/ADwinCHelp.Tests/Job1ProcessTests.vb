@@ -44,6 +44,10 @@ Public Class Job1ProcessTests
         Finally
             If Not P.HasExited Then P.Kill()
             If Not P2.HasExited Then P2.Kill()
+            ' Mono serves an IPC port as a socket file, which the ended program leaves behind.
+            For Each Port As String In {ID, H.ID & "c"}
+                IO.File.Delete(IO.Path.Combine(IO.Path.GetTempPath(), "IPC_ADwinC_Help" & Port))
+            Next
         End Try
     End Sub
 End Class
