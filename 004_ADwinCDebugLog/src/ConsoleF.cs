@@ -143,7 +143,10 @@ namespace ADwinC_DebugLog
             bool success;
             Dictionary<int, List<string>> localLogs;
 
-            success = LogData.InterpretLogs(out localLogs);
+            // A stretch that fails to decode is dropped like an empty one, so its id is still
+            // removed below and later tasks do not wait for it.
+            try { success = LogData.InterpretLogs(out localLogs); }
+            catch (Exception) { success = false; localLogs = null; }
 
             if (success)
             {
@@ -254,6 +257,13 @@ namespace ADwinC_DebugLog
 
         private void Ui_T_Tick(object sender, EventArgs e)
         {
+            // A new start on the device discards all panes, so channels are rebuilt from the
+            // entries decoded since; newStart is set before the first of them is decoded.
+            if (LogData.newStart)
+            {
+                LogData.newStart = false;
+                ClearChannel();
+            }
             if (PrintToLog_CB.Checked)
                 WriteLogsToText();
             if (PrintToFile_CB.Checked)
@@ -333,13 +343,6 @@ namespace ADwinC_DebugLog
                     ReadData_BW.RunWorkerAsync();
             }
 
-            // A new start on the device discards all panes and pending UI entries, so channels are
-            // rebuilt from the next data.
-            if (LogData.newStart)
-            {
-                LogData.newStart = false;
-                ClearChannel();
-            }
             // Indicators
             if (LogData.bufferOverflow)
             {
@@ -357,9 +360,9 @@ namespace ADwinC_DebugLog
 
             while (State != ADwinState.NotBooted)
             {
-                // When header parsing fails the flag is cleared so the loop waits for fresh data
-                // instead of parsing the same header again.
-                if (!LogData.InterpretHeader()) LogData.newIntLog = false;
+                // Takes one snapshot off the queue; once it is empty the flag is cleared so the loop
+                // waits for fresh data.
+                LogData.InterpretHeader();
 
                 while (!LogData.newIntLog)
                 {
@@ -431,12 +434,13 @@ namespace ADwinC_DebugLog
 
         private void SelectLogSave()
         {
-            // Spaces, dots and colons from the current date and time are replaced with underscores
-            // to make a default file name.
+            // Spaces, dots, colons and slashes from the current date and time are replaced with
+            // underscores to make a default file name.
             StringBuilder defFilename = new StringBuilder("ADwinLog_" + DateTime.Now.ToString());
             defFilename.Replace(" ", "_");
             defFilename.Replace(".", "_");
             defFilename.Replace(":", "_");
+            defFilename.Replace("/", "_");
             PrintFile_SFD.FileName = defFilename.ToString();
             DialogResult result = PrintFile_SFD.ShowDialog(this);
 
@@ -513,12 +517,6 @@ namespace ADwinC_DebugLog
 
         private void ClearChannel()
         {
-            // Clear logs
-            foreach (var item in uiLogs)
-            {
-                uiLogs[item.Key].Clear();
-            }
-
             // Clear Channels
             logChannels.Clear();
             channelLabels.Clear();

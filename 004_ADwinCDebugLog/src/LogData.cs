@@ -115,7 +115,8 @@ namespace ADwinC_DebugLog
             int[] logsI;
             lock (readLogs)
             {
-                if (readLogs.Count == 0) { return false; }
+                // An empty queue clears newIntLog, so the reader waits for the next snapshot.
+                if (readLogs.Count == 0) { newIntLog = false; return false; }
                 logsI = readLogs.Dequeue();
             }
 
@@ -235,10 +236,11 @@ namespace ADwinC_DebugLog
             value = new byte[log.LogsI.Length * 4];
             Buffer.BlockCopy(log.LogsI, 0, value, 0, value.Length);
             if (log.Read == log.Write) { return false; }
-            // The writer wrapped. Read 900, Write 60, Length 1000 decodes 900–999, then 20–59.
+            // The writer wrapped. Read 900, Write 60, Length 1000 decodes 900–999, then 20–59;
+            // Read 1000 decodes only 20–59.
             if (log.Write < log.Read)
             {//ring buffer end > starts
-                log.LoopValue(log.Read, log.Length, value, ref logsStr);
+                if (log.Read < log.Length) log.LoopValue(log.Read, log.Length, value, ref logsStr);
                 log.LoopValue(startRead, log.Write, value, ref logsStr);
             }
             else

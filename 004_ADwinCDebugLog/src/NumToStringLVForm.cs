@@ -161,10 +161,12 @@ namespace ADwinC_DebugLog
         private void Edit_B_Click(object sender, EventArgs e)
         {
             if (!TryInterpretInput(out var kvp)) { return; }
+            int selected = Dictionary_LB.SelectedIndex;
             // With an existing key the entry was updated in place and nothing is deleted; if that
             // key belongs to another entry, the selected one stays.
             if (!AddPair(kvp)) { return; }//Idx Änderung enthält schon eintrag -> wird nur geaendert
-            DeletePair(Dictionary_LB.SelectedIndex);
+            // An entry inserted at or before the selected one moves it down by one.
+            DeletePair(LogData.fValuePairs.IndexOfKey(kvp.Key) <= selected ? selected + 1 : selected);
             // Deleting shifts indices, so the new key's index is looked up again.
             Dictionary_LB.SelectedIndex = LogData.fValuePairs.IndexOfKey(kvp.Key);//Anzeigen ändern wegen der Idx veränderung
         }
