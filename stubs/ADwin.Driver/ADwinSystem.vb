@@ -3,7 +3,8 @@
 ' and the extension read it) and a test or run see one device:
 '   %ADWIN_DEVICE_DIR% (default: <temp>/ADwinDevice)
 '     <n>/              a configured device with device number n (decimal)
-'       booted          written by Boot, holds the processor type
+'       booted          written by Boot, holds the booted processor type
+'       processor       optional, written by a run: the device's processor type (e.g. ADwin12)
 '       Process<k>.txt  key=value lines: Image, Status, Started, Delay, TriggerSource,
 '                       StackSize, UsedStackSize
 '       Par.txt         one line "index=value" per Par, FPar.txt the same for FPar
@@ -163,10 +164,13 @@ Namespace ADwin.Driver
             WriteFile(BootFile, Processor.ToString())
         End Sub
 
+        ''' <summary>The device's processor: the file "processor" where a run names it, else the booted type.</summary>
         Public ReadOnly Property ProcessorType As ProcessorType
             Get
                 CheckAnswer()
-                Return CType([Enum].Parse(GetType(ProcessorType), File.ReadAllText(BootFile).Trim()), ProcessorType)
+                Dim f As String = Path.Combine(DeviceDirectory, "processor")
+                If Not File.Exists(f) Then f = BootFile
+                Return CType([Enum].Parse(GetType(ProcessorType), File.ReadAllText(f).Trim()), ProcessorType)
             End Get
         End Property
 
