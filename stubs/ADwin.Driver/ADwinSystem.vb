@@ -74,11 +74,8 @@ Namespace ADwin.Driver
     End Class
 
     Public NotInheritable Class Tools
-        Private Shared Pattern As String
-
-        ''' <summary>The stand-in keeps the pattern and writes no driver debug log.</summary>
+        ''' <summary>The stand-in writes no driver debug log, so the pattern has nothing to select.</summary>
         Public Shared Sub SetExtendedDebugPattern(ByVal Pattern As String)
-            Tools.Pattern = Pattern
         End Sub
     End Class
 
