@@ -409,8 +409,8 @@ namespace ADwinC_DebugLog
                     lastTime = time;
                     // A gap over 21474836 steps (about 2.1 sec) sets the flag; a time going
                     // backwards wraps the unsigned difference and sets it too. Only a new start
-                    // clears it.
-                    if (timeDeff > 21474836) { bufferOverflow = true; }
+                    // clears it. Each such gap counts for the statistics printed at closing.
+                    if (timeDeff > 21474836) { bufferOverflow = true; bufferOverflowCount++; }
                 }
                 else if (values[i] == 0x0B)
                 {//float value gefunden

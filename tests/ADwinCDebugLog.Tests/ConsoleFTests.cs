@@ -184,13 +184,14 @@ namespace ADwinCDebugLog.Tests
         public void ClosingPrintsTheStatistics()
         {
             Device(1, true);
-            Data248(1, 1, Rec(1, 1, 0, "one"));
+            // A time jump of 3 sec counts as one buffer overflow.
+            Data248(1, 1, Rec(1, 1, 0, "one"), Rec(1, 1, 30000000, "two"));
             var output = new StringWriter();
             TextWriter console = Console.Out;
             Console.SetOut(output);
-            try { WithConsole(f => { Pick(f, 1); Assert.True(Until(() => Pane(f, 1).Length == 1)); }); }
+            try { WithConsole(f => { Pick(f, 1); Assert.True(Until(() => Pane(f, 1).Length == 2)); }); }
             finally { Console.SetOut(console); }
-            Assert.Matches("^Interpret Threads Used: [1-9]\\d*\r?\nBuffer Overflow Count: 0\r?\n$", output.ToString());
+            Assert.Matches("^Interpret Threads Used: [1-9]\\d*\r?\nBuffer Overflow Count: 1\r?\n$", output.ToString());
         }
     }
 }

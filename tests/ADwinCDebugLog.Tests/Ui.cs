@@ -54,6 +54,7 @@ namespace ADwinCDebugLog.Tests
             LogData.fValuePairs.Clear();
             LogData.newIntLog = LogData.newByteLog = LogData.newStart = LogData.bufferOverflow = false;
             LogData.printTime = LogData.printProcess = false;
+            LogData.bufferOverflowCount = 0;
         }
 
         public void Dispose()
