@@ -16,7 +16,7 @@ Public Class fInfo
         ' Any failure, such as a missing exe or an unparsable version, is swallowed. The label
         ' then keeps "ADwinC_VStool:#" with an empty second column.
         Try
-            Dim myFile As String = System.IO.Path.Combine(pathADwinC, "ADwinC_VStool.exe")
+            Dim myFile As String = System.IO.Path.Combine(pathADwinC, "ADwinCVStool.exe")
             Dim XX As String = GetFileVersionInfo(myFile).ToString
             lblADwinC_VStool.Text += XX
         Catch ex As Exception

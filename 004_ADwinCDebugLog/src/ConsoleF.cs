@@ -462,13 +462,13 @@ namespace ADwinC_DebugLog
             try
             {
                 Tools.SetExtendedDebugPattern("AdWiN_All");
-                // A new system object is shared with LogData before the device number is set. If
+                // The new system object is handed to LogData once its device number is set. If
                 // setting the number throws, the local reference becomes null while LogData keeps
-                // the new object.
+                // the device before.
                 adwin = new ADwinSystem();
-                LogData.adwin = adwin;
                 // Throws exception if device is not connected
                 adwin.DeviceNumber = deviceNo;
+                LogData.NewDevice(adwin);
             }
             catch (Exception)
             {

@@ -53,6 +53,19 @@ namespace ADwinC_DebugLog
         public static SortedList<float, string> fValuePairs = new SortedList<float, string>();
         private delegate void LoopValues(int start, int stop, byte[] values, ref Dictionary<int, List<string>> logs);
         /// <summary>
+        /// A newly picked device is read from its own start, as at program start.
+        /// </summary>
+        public static void NewDevice(ADwinSystem system)
+        {
+            lock (readLogs)
+            {
+                adwin = system;
+                readLogs.Clear();
+                readI = startRead;
+                processRunning = false;
+            }
+        }
+        /// <summary>
         /// The type only changes while no process runs. Returns whether DBT now equals the request,
         /// so asking for the current type succeeds.
         /// </summary>
@@ -90,10 +103,11 @@ namespace ADwinC_DebugLog
         /// </summary>
         public static bool ReadLog()
         {//liest Logs aus dem ADwin Speicher und stellt diese in die Warteschlange (wenn vorhanden)
+            ADwinSystem system = adwin;
             int[] interpreter;
             try
             {
-                interpreter = adwin.Datas[248].GetAsInt32();/*hole array vom ADwin*/
+                interpreter = system.Datas[248].GetAsInt32();/*hole array vom ADwin*/
             }
             catch (ADwinSystemException)
             {
@@ -101,7 +115,8 @@ namespace ADwinC_DebugLog
             }
             lock (readLogs)
             {
-                readLogs.Enqueue(interpreter);
+                // A snapshot of the device picked before is dropped.
+                if (system == adwin) readLogs.Enqueue(interpreter);
             }
             newIntLog = true;
             return true;

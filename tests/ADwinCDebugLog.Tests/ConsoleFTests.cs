@@ -96,6 +96,27 @@ namespace ADwinCDebugLog.Tests
         }
 
         [Fact]
+        public void AnotherDeviceIsReadFromItsOwnStart()
+        {
+            Device(1, true);
+            Device(2, true);
+            Data248(1, 1, Rec(1, 1, 0, "one"), Rec(1, 1, 10000000, "one more"));
+            Data248(2, 1, Rec(2, 5, 0, "two, longer than device 1's records"));
+            WithConsole(f =>
+            {
+                Pick(f, 1);
+                Assert.True(Until(() => Pane(f, 1).Length == 2));
+                // Pumped without pause, as by an idle window, so a read of device 1 is under way at the pick.
+                var idle = System.Diagnostics.Stopwatch.StartNew();
+                while (idle.ElapsedMilliseconds < 300) Application.DoEvents();
+                Pick(f, 2);
+                Assert.True(Until(() => Pane(f, 5).Length == 1 && Pane(f, 1).Length == 0));
+                Assert.Equal("[Proc2]" + Sec(0) + "two, longer than device 1's records", Pane(f, 5)[0]);
+                Assert.Equal(0, LogData.bufferOverflowCount);
+            });
+        }
+
+        [Fact]
         public void PanesShowRecordsAndRestartClearsThem()
         {
             Device(1, true);

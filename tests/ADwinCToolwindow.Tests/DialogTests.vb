@@ -91,6 +91,15 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub About_shows_the_file_version_of_the_build_helper_in_the_install_root()
+        MGlobal.pathADwinC = Checkout.Datei("stubs/InstallRoot/ADwinC")
+        Using I As New fInfo
+            GetType(fInfo).GetMethod("Set_Version_Labels", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(I, Nothing)
+            Assert.Matches("^ADwinC_VStool:#\d+\.\d+\.\d+\.\d+$", I.lblADwinC_VStool.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub The_info_and_stack_test_dialogs_find_their_images()
         Using I As New fInfo
             Assert.NotNull(I.panelLogo.BackgroundImage)

@@ -38,3 +38,10 @@ Public Class IDEProjekt
         Return CType(New IDEProjekt(GetType(EnvDTE.Project), Path.Combine(Ordner, Name & ".vcxproj")).GetTransparentProxy(), EnvDTE.Project)
     End Function
 End Class
+
+''' <summary>Files of the checkout, found from the test's output folder.</summary>
+Public Module Checkout
+    Public Function Datei(ByVal Teil As String) As String
+        Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../..", Teil))
+    End Function
+End Module

@@ -93,6 +93,15 @@ Public Class ProcessConfigTests
     End Sub
 
     <Fact>
+    Public Sub The_default_header_and_the_sample_hold_every_define()
+        For Each Datei As String In {"stubs/InstallRoot/ADwinC/Lib/Common/Includes/ADwinProcessConfig.h", "002_ADwinCVStool/sample/ProcessConfig.h"}
+            Dim C As cProcessConfig = cProcessConfig.New_Item(IDEProjekt.Neu("Proc", File.ReadAllText(Checkout.Datei(Datei))))
+            C.Read_ProcessConfig()
+            Assert.Equal("1.0", C.UserVersion)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub A_project_without_ProcessConfig_h_cannot_be_read()
         Dim C As cProcessConfig = cProcessConfig.New_Item(IDEProjekt.Neu("Proc", Nothing))
         Assert.False(C.processConfigExists)

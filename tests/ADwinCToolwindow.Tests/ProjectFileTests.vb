@@ -65,6 +65,13 @@ Public Class ProjectFileTests
     End Sub
 
     <Fact>
+    Public Sub The_sample_project_is_a_device_project()
+        Dim R As New cProjectReader
+        Assert.True(R.Read(Checkout.Datei("002_ADwinCVStool/sample/Sample.vcxproj")))
+        Assert.True(R.isAdwinProject)
+    End Sub
+
+    <Fact>
     Public Sub An_unreadable_project_file_is_no_device_project()
         Dim R As New cProjectReader
         Assert.False(R.Read(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".vcxproj")))
