@@ -628,6 +628,7 @@ Module Main
         ' A missing key or an empty "BTL" value ends with GE0401. Every library path below is the
         ' root plus a fixed "ADwinC\..." suffix.
         If RegKey IsNot Nothing Then KeyValue = CType(RegKey.GetValue(KeyName), String)
+        If RegKey IsNot Nothing Then RegKey.Close()
 
         If KeyValue = Nothing Then
             Throw New Exception(My.Application.Info.Title & err_GE0401_NoRegistryKeyFound &
@@ -985,7 +986,7 @@ Module Main
                                         ' path.
                                         If File.Exists(ProjectDatas.m_Path_Project & Dependency) = True Or
                                             File.Exists(ProjectDatas.m_Path_Project & "\" & Dependency) = True Then
-                                            Dependency = Path.Combine("$(PROJ_PATH)\", Dependency)
+                                            Dependency = Path.Combine("$(PROJ_PATH)\", Dependency.TrimStart("\"c))
                                             cData.m_Dependencies.Add(Dependency)
                                         ElseIf Dependency.Contains(ProjectDatas.m_Path_Project) = True And
                                             File.Exists(Dependency) = True Then

@@ -23,6 +23,17 @@ Public Class ADwinCVStoolTests
         End Using
     End Sub
 
+    ' A Dependencies.txt line names files relative to the project, with or without a leading backslash.
+    <Fact>
+    Public Sub Gen_UserDependencies_StayInTheProject()
+        Using r As New Run
+            r.Edit("p/Sample.vcxproj", "<Text Include=""ADwinC_Makefile.mak"" />", "<Text Include=""Dependencies.txt"" />")
+            File.WriteAllText(r.P("p/Dependencies.txt"), "Sample.c: \Process.h")
+            Assert.Equal(0, r.Mode("Gen"))
+            Assert.Contains(File.ReadAllLines(r.P("p/build/Makefile.mak")), Function(l) l.Contains("$(PROJ_PATH)\Process.h"))
+        End Using
+    End Sub
+
     ' Job 2: Acc stops the running process, loads the built image and starts it when AUTOSTART is set.
     <Theory>
     <InlineData(True, "loaded and started.")>
