@@ -58,7 +58,7 @@ Public Class FProcessConfig
                 ADwinProjects.SelectedIndex = -1
             End If
         Catch ex As Exception
-
+            Fehlermeldung(ex)
         End Try
     End Sub
 
@@ -256,6 +256,8 @@ Public Class FProcessConfig
                         File.Copy(_Source, _destination, True)
 
                         If actualItem.processConfigExists Then
+                            actualItem.Read_ProcessConfig()
+                            GBProcessSettings.Enabled = True
                             ProcessConfig_2_Form(actualItem)
                             Refresh_List(actualItem)
                         End If

@@ -47,7 +47,7 @@ Public Class FStackTestAnalysis
 
         With MGlobal.myADwin
             ' Only the two no-answer statuses repeat the query, adding a dot per try; then only
-            ' Abbruch ends the loop.
+            ' Abbruch ends the loop. DoEvents lets the cancel click through.
             Do
                 Select Case .Processes(Nr).Info.GetUsedStackSize(1, MP, ok, False)
                     Case ProcessInfo.GetUsedStackSizeStatus.ProcessHaveNeverBeenStarted
@@ -105,6 +105,7 @@ Public Class FStackTestAnalysis
                         LInfo(Nr - 1).UsedStackSize &= "."
                         BS.ResetBindings(False)
                 End Select
+                Application.DoEvents()
                 If Abbruch Then
                     Exit Sub
                 End If
@@ -129,6 +130,7 @@ Public Class FStackTestAnalysis
 
                 For i = 1 To 10
                     LInfo(i - 1).UsedStackSize = ""
+                    LInfo(i - 1).BMP = New Bitmap(16, 16)
                 Next
                 BS.ResetBindings(False)
 

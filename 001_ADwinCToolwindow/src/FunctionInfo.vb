@@ -15,10 +15,11 @@ Public Class FunctionInfo
         If File.Exists(filePath) = False Then
             Return New FunctionInfo
         End If
-        Dim fileStream As FileStream = New FileStream(filePath, FileMode.Open)
-        Dim serializer As XmlSerializer = New XmlSerializer(GetType(FunctionInfo))
-        Dim funcs As FunctionInfo = CType(serializer.Deserialize(fileStream), FunctionInfo)
-        fileStream.Close()
+        Dim funcs As FunctionInfo
+        Using fileStream As FileStream = New FileStream(filePath, FileMode.Open)
+            Dim serializer As XmlSerializer = New XmlSerializer(GetType(FunctionInfo))
+            funcs = CType(serializer.Deserialize(fileStream), FunctionInfo)
+        End Using
 
         Return funcs
 

@@ -199,7 +199,7 @@ Public NotInheritable Class HelpCommand
         MGlobal.IPC_Help = New cIPC(MGlobal.ADwinHelpCommand.package)
 
         If VisualStudioLanguage = eVisualStudioLanguage.GERMAN Then
-            ADwinHelpCommand.helpFile = Path.Combine(MGlobal.pathADwinC, "ADwinC_eng.chm")
+            ADwinHelpCommand.helpFile = Path.Combine(MGlobal.pathADwinC, "ADwinC_ger.chm")
         Else
             ADwinHelpCommand.helpFile = Path.Combine(MGlobal.pathADwinC, "ADwinC_eng.chm")
         End If

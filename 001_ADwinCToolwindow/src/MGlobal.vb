@@ -419,9 +419,10 @@ Module MGlobal
 
                         R.Read(Datei)
                         If (R.isAdwinProject) Then
-                            ' The reader already holds the file contents read before this save.
-                            ' Edit_Settings writes that copy back to disk.
+                            ' The project is saved and read again, so Edit_Settings works on the
+                            ' saved contents.
                             Project.Save()
+                            R.Read(Datei)
                             R.Edit_Settings(Einstellungen.Intellisense_Prebuild_System_Processor_Text)
                         End If
                     End If

@@ -33,13 +33,13 @@ Partial Public Class ToolwindowControl : Inherits System.Windows.Controls.UserCo
     Public Sub Einstellungen_setzen()
 
 
-        ' If the device number cannot be set, the error is dropped so that the buttons below still
-        ' get their enabled state.
+        ' If the device number cannot be set, the error is shown and the buttons below still get
+        ' their enabled state.
         Try
             myADwin.DeviceNumber = Einstellungen.DeviceNo
 
         Catch ex As Exception
-
+            Fehlermeldung(ex)
         End Try
 
         Dim erlaubt As Boolean = Not Einstellungen.DoNotAccessTheDevice

@@ -123,6 +123,7 @@ Public Class UCProcess
                         Me.TBDelay.Text = "EXTERN"
                         Me.TBDelay.ToolTip = ""
                         Me.TBDelay.IsReadOnly = True
+                        oldProcessdelay = -1
                     Else
 
                         ' The text is rewritten only when the delay changes, so a typed value is
@@ -190,8 +191,10 @@ Public Class UCProcess
         Try
             myADwin.Processes.Item(Nr).Start()
 
+        Catch ex As ADwinSystemException
+            ADwinFehlermeldung(ex, "Start Process")
         Catch ex As Exception
-            ADwinFehlermeldung(CType(ex, ADwinSystemException), "Start Process")
+            Fehlermeldung(ex)
         End Try
 
     End Sub
@@ -201,8 +204,10 @@ Public Class UCProcess
         Try
             myADwin.Processes.Item(Nr).Stop()
 
+        Catch ex As ADwinSystemException
+            ADwinFehlermeldung(ex, "Stop Process")
         Catch ex As Exception
-            ADwinFehlermeldung(CType(ex, ADwinSystemException), "Stop Process")
+            Fehlermeldung(ex)
         End Try
 
     End Sub
@@ -219,7 +224,7 @@ Public Class UCProcess
     End Sub
 
     Private Sub TBDelay_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles TBDelay.PreviewKeyDown
-        Dim Frequenz As Integer
+        Dim Frequenz As Long
 
         If e.Key = Key.Enter Then
             Try
@@ -253,8 +258,8 @@ Public Class UCProcess
                     ' Enter with a unit converts the frequency to a cycle count. For example, "10
                     ' kHz" gives 1 / (10 * 1000 * 1e-9) = 100000 on ADwin9, and 1 / (10000 *
                     ' 1.5e-9) ≈ 66667 on ADwin12.
-                    If myADwin.ProcessorType = ADwin.Driver.ProcessorType.ADwin9 Then Frequenz = CInt(1.0 / (doub * Multiplikator * (1.0 / 1000 / 1000 / 1000)))
-                    If myADwin.ProcessorType = ADwin.Driver.ProcessorType.ADwin12 Then Frequenz = CInt(1.0 / (doub * Multiplikator * (1.5 / 1000 / 1000 / 1000)))
+                    If myADwin.ProcessorType = ADwin.Driver.ProcessorType.ADwin9 Then Frequenz = CLng(1.0 / (doub * Multiplikator * (1.0 / 1000 / 1000 / 1000)))
+                    If myADwin.ProcessorType = ADwin.Driver.ProcessorType.ADwin12 Then Frequenz = CLng(1.0 / (doub * Multiplikator * (1.5 / 1000 / 1000 / 1000)))
 
                     If Frequenz > Int32.MaxValue Then Frequenz = Int32.MaxValue
 
@@ -285,6 +290,7 @@ Public Class UCProcess
 
         If e.Key = Key.Escape Then
             e.Handled = True
+            oldProcessdelay = -1
 
             Me.MoveFocus(New TraversalRequest(FocusNavigationDirection.Next))
 

@@ -19,11 +19,11 @@ Public Class cADwinBooten
             Dim Adw As New ADwinSystem
             Adw.DeviceNumber = DeviceNo
             Adw.Boot(ProzessorTyp)
-        Catch ex As Exception
-            ' The exception is caught here, so e.Error stays Nothing and only this flag
-            ' reports the failure to RunWorkerCompleted.
+        Catch ex As ADwinSystemException
+            ' A driver exception is caught here, so e.Error stays Nothing and only this flag
+            ' reports the failure to RunWorkerCompleted. Any other exception reaches it as e.Error.
             NetworktTimeout = True
-            ADwinFehlermeldung(CType(ex, ADwinSystemException), "") 'Im RunWorkerCompleted gibt es keine Fehlermeldung beim Netzwerk-Timeout. daher ADwinFehlermeldung aufrufen, auch wenn beim Abschluss RunWorkerError anstlatt RunWorkerCompleted aufgerufen wird.
+            ADwinFehlermeldung(ex, "") 'Im RunWorkerCompleted gibt es keine Fehlermeldung beim Netzwerk-Timeout. daher ADwinFehlermeldung aufrufen, auch wenn beim Abschluss RunWorkerError anstlatt RunWorkerCompleted aufgerufen wird.
         End Try
     End Sub
 

@@ -20,6 +20,7 @@ Public Class cIPC
             ' If no WebBrowser can be created, the help program is not started and the method
             ' returns without a message.
             Dim IPC_browser As New System.Windows.Forms.WebBrowser()
+            IPC_browser.Dispose()
         Catch
 
             Exit Sub
@@ -37,7 +38,7 @@ Public Class cIPC
         ' instance.
         StartProg.Arguments = IPC_ID
 
-        Process.Start(StartProg)
+        Process.Start(StartProg)?.Dispose()
 
     End Sub
 
@@ -62,7 +63,7 @@ Public Class cIPC
             Dim i As Integer = 1
             While True
                 Try
-                    Dim x As String = IPC_ADwinC_Help_Server.Version
+                    IPC_version_Server = IPC_ADwinC_Help_Server.Version
                     Exit Sub
                 Catch exc As Exception
                     System.Threading.Thread.Sleep(500)

@@ -95,9 +95,9 @@ Public Class cLogData
 
         If bytesWritten < CULng(i(0)) Then
             Dim diff As UInt64 = CULng(i(0)) - bytesWritten
-            ' Example: the counter moves from 100 to 5000 with a 1000-element snapshot, so diff
-            ' 4900 > 1000 sets the overflow flag.
-            If diff > CULng(i.Length) Then
+            ' Example: the counter moves from 100 to 5000 with a 500-element (4000-byte) snapshot,
+            ' so diff 4900 > 4000 sets the overflow flag.
+            If diff > CULng(i.Length) * 8 Then
                 bufferOverflow = True
             End If
         End If
@@ -419,7 +419,7 @@ Public Class cLogData
             End If
 
             If isInt Then
-                value = BitConverter.ToUInt32(values, i).ToString()
+                value = BitConverter.ToInt32(values, i).ToString()
             Else
                 value = BitConverter.ToSingle(values, i).ToString()
             End If

@@ -430,7 +430,7 @@ Public Class cProcessConfig
             Next
 
             ' All nine settings must be present. If one is missing, the exception leaves
-            ' need2read True, so Change_ProcessConfig will not patch lines.
+            ' need2read True, so Change_ProcessConfig will not write the file.
             For Each item As KeyValuePair(Of Integer, cDefine) In dictSettings
                 If item.Value.editorLine = -1 Then
                     Select Case item.Key
@@ -471,8 +471,8 @@ Public Class cProcessConfig
         Dim definevalue As String = ""
         Dim thisline As String = ""
 
-        ' Lines are patched only after a complete read. Otherwise the cached lines are written
-        ' back unchanged.
+        ' Lines are patched only after a complete read. Otherwise nothing is written and the
+        ' call throws, so the edits stay pending.
         If processConfigExists = True And need2read = False Then   'Process Configuration file found and found positions to changes within the file
 
             For Each item As KeyValuePair(Of Integer, cDefine) In dictSettings
@@ -529,6 +529,8 @@ Public Class cProcessConfig
                 item.Value.defineNameValueLength = definemember.Length
                 processConfigLines(item.Value.editorLine) = thisline
             Next
+        Else
+            Throw New Exception("ProcessConfig.h has not been read completely!")
         End If
         ' The file is rewritten from the cached lines, so any edits made to it on disk since
         ' the read are overwritten.

@@ -94,7 +94,9 @@ Public Class fInfo
 
     Private Sub LicenseLabel_Paint(sender As Object, e As PaintEventArgs) Handles LabelLicenseADbasic.Paint, LabelLicenseAdwinC.Paint, LabelLicenseTestkey.Paint, LabelLicenseTiCobasic.Paint, LabelLicenseMatlab.Paint, LabelLicenseSimulink.Paint
         Dim lbl As Label = CType(sender, Label)
-        e.Graphics.FillRectangle(New SolidBrush(LabelLicenseADbasic.BackColor), e.ClipRectangle)
+        Using Hintergrund As New SolidBrush(LabelLicenseADbasic.BackColor)
+            e.Graphics.FillRectangle(Hintergrund, e.ClipRectangle)
+        End Using
         ' '#' separates columns: the first segment is drawn at x=2, the second at 60 and the third
         ' at 100, all scaled by the DPI factor. Any further segments reuse x=100.
         Dim MyStringArray() As String = lbl.Text.Split("#"c)
@@ -111,13 +113,15 @@ Public Class fInfo
                     StartX = Mit_DPIFaktor_umrechnen(100)
             End Select
             IndexVal += 1
-            e.Graphics.DrawString(LabelInhalt, lbl.Font, New SolidBrush(Color.Black), StartX, 2)
+            e.Graphics.DrawString(LabelInhalt, lbl.Font, Brushes.Black, StartX, 2)
         Next
     End Sub
 
     Private Sub VersionLabel_Paint(sender As Object, e As PaintEventArgs) Handles lblADwinC_VStool.Paint
         Dim lbl As Label = CType(sender, Label)
-        e.Graphics.FillRectangle(New SolidBrush(LabelLicenseADbasic.BackColor), e.ClipRectangle)
+        Using Hintergrund As New SolidBrush(LabelLicenseADbasic.BackColor)
+            e.Graphics.FillRectangle(Hintergrund, e.ClipRectangle)
+        End Using
         ' This label has only two columns, with the second one at x=100.
         Dim MyStringArray() As String = lbl.Text.Split("#"c)
         Dim StartX As Integer = 2
@@ -131,7 +135,7 @@ Public Class fInfo
                     StartX = Mit_DPIFaktor_umrechnen(100)
             End Select
             IndexVal += 1
-            e.Graphics.DrawString(LabelInhalt, lbl.Font, New SolidBrush(Color.Black), StartX, 2)
+            e.Graphics.DrawString(LabelInhalt, lbl.Font, Brushes.Black, StartX, 2)
         Next
     End Sub
 

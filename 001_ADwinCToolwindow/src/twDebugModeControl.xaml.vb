@@ -70,9 +70,9 @@ Public Class twDebugModeControl
         Resources.Item("HeaderVordergrund") = VG
 
         ZelleHG = HG
-        Resources.Item("ZelleHintergrund") = ZelleHG
+        If Eintraege.Count = 0 Then Resources.Item("ZelleHintergrund") = ZelleHG
         ZelleVG = getThemeMediaBrush(Microsoft.VisualStudio.PlatformUI.EnvironmentColors.CommandBarTextActiveColorKey)
-        Resources.Item("ZelleVordergrund") = ZelleVG
+        If Eintraege.Count = 0 Then Resources.Item("ZelleVordergrund") = ZelleVG
 
         Resources.Item("GridLineFarbe") = getThemeMediaBrush(Microsoft.VisualStudio.PlatformUI.EnvironmentColors.CommandBarTextActiveColorKey)
 

@@ -229,9 +229,12 @@ Partial Public Class twOutputControl
         If interpreted Then
             Dim currentSpinwait As New SpinWait
             'wenn ein anderer Thread noch im Zugriff ist während dieser fertig ist, warte so lang, bis dieser fertig ist
-            While currentThreadsIds.Contains(currentId - 1)
+            Do
+                SyncLock currentThreadsIds
+                    If Not currentThreadsIds.Contains(currentId - 1) Then Exit Do
+                End SyncLock
                 currentSpinwait.SpinOnce()
-            End While
+            Loop
             SyncLock uiLogs
                 For Each log In logs
                     ' uiLogs is keyed by Byte, so a key outside 0..255 is dropped here rather than
@@ -348,11 +351,11 @@ Partial Public Class twOutputControl
 
     Private Sub ReadParams_BW_DoWork(sender As Object, e As DoWorkEventArgs)
         ' Runs while Booted or Running. After each header pass it waits in 100 ms steps until
-        ' newIntLog is set.
+        ' newIntLog is set or the state falls below Booted.
         While State >= ADwinState.Booted
 
             cLogData.InterpretHeader(AddressOf SetADwinState)
-            While Not cLogData.newIntLog
+            While Not cLogData.newIntLog AndAlso State >= ADwinState.Booted
                 Thread.Sleep(100)
             End While
         End While

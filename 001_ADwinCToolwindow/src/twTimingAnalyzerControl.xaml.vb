@@ -148,6 +148,7 @@ Partial Public Class twTimingAnalyzerControl
             P8 = ""
             P9 = ""
             P10 = ""
+            OnPropertyChanged(String.Empty)
         End Sub
 
         ''' <summary>

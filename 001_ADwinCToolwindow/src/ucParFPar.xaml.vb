@@ -92,14 +92,15 @@ Partial Public Class UCParFPar
                 Try
                     Dim nPar As Integer = ParseHexDezZahl(Txt)
                     ' The device array is indexed by Nr and the list by Nr - 1. The row and its
-                    ' edit flag change only after parsing and the write succeed. On failure the
-                    ' flag stays set, so polling keeps leaving the cell alone.
+                    ' edit flag change only after parsing and the write succeed. On failure the edit
+                    ' stays open and the flag stays set, so polling keeps leaving the cell alone.
                     myADwin.Pars(Par.Nr).Value = nPar
                     Me.Daten(Par.Nr - 1).Par = nPar
                     Par.Par_ist_im_Editmode = False
                 Catch ex As Exception
                     Fehlermeldung(ex)
                     EditTextBox.Text = Me.Daten(Par.Nr - 1).ParTxt
+                    e.Cancel = True
                     Exit Sub
                 End Try
             Else
@@ -117,6 +118,7 @@ Partial Public Class UCParFPar
                 Catch ex As Exception
                     Fehlermeldung(ex)
                     EditTextBox.Text = Me.Daten(Par.Nr - 1).FParTxt
+                    e.Cancel = True
                     Exit Sub
                 End Try
             Else

@@ -425,6 +425,7 @@ Namespace ADwin.Driver
             If Value("Started", "False") <> "True" Then Return GetUsedStackSizeStatus.ProcessHaveNeverBeenStarted
             Dim used As String = Value("UsedStackSize", Nothing)
             If used Is Nothing Then Return GetUsedStackSizeStatus.NoStackSizeInfo
+            If used = "" Then Return GetUsedStackSizeStatus.NoAnswerFromProcess
             UsedStackSize = Integer.Parse(used, CultureInfo.InvariantCulture)
             Return GetUsedStackSizeStatus.NoError
         End Function

@@ -27,6 +27,18 @@ Public Class BuildTests
     End Sub
 
     <Fact>
+    Public Sub A_device_project_is_saved_before_its_define_is_written()
+        Dim P As EnvDTE.Project = IDEProjekt.Neu("Proc", Nothing)
+        File.WriteAllText(P.FullName, File.ReadAllText(P.FullName).Replace("<ItemGroup>", "<PropertyGroup><NMakePreprocessorDefinitions>WIN32</NMakePreprocessorDefinitions></PropertyGroup><ItemGroup>"))
+
+        MGlobal.Change_VCXPROJ(P)
+
+        Dim Inhalt As String = File.ReadAllText(P.FullName)
+        Assert.Contains("<!-- saved -->", Inhalt)
+        Assert.Contains("WIN32;" & MGlobal.Einstellungen.Intellisense_Prebuild_System_Processor_Text, Inhalt)
+    End Sub
+
+    <Fact>
     Public Sub The_function_lists_of_the_chosen_system_fill_the_help_table()
         Dim Ordner As String = Path.Combine(Path.GetTempPath(), "ADwinC.Tests." & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(Ordner, "X_T121"))

@@ -45,6 +45,7 @@ End Class
 
 <Collection("ADwin device")>
 Public Class DeviceMonitorTests
+    Implements IClassFixture(Of WpfTypeNames)
 
     ''' <summary>One poll, as the tool window's timer tick starts it.</summary>
     Private Shared Function Lesen(ByVal DeviceNo As Integer) As Tuple(Of ClassADwinTimer.eDatenErgebnis, ClassADwinTimer.ClassADwinDaten)
@@ -147,6 +148,20 @@ Public Class DeviceMonitorTests
                 Assert.False(.MitDebugInformation(2))
             End With
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Timing_values_cleared_when_monitoring_stops_are_announced_to_the_grid()
+        Dim Zeile As New twTimingAnalyzerControl.cDaten("min. Length")
+        Zeile.Schreibe(1, "10")
+        Dim Namen As New List(Of String)
+        AddHandler Zeile.PropertyChanged, Sub(s, e) Namen.Add(e.PropertyName)
+
+        Zeile.Loeschen()
+
+        Assert.Equal("", Zeile.P1)
+        ' An empty name tells a binding that every column changed.
+        Assert.Equal({""}, Namen)
     End Sub
 
     <Fact>

@@ -78,6 +78,23 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub The_stack_test_of_a_process_that_does_not_answer_ends_on_cancel()
+        Using Geraet As New StandInDevice
+            Geraet.Lade_Prozess(1, "Started=True", "StackSize=120000", "UsedStackSize=")
+            Dim F As New FStackTestAnalysis
+            AddHandler F.Shown, Sub()
+                                    F.BeginInvoke(New Action(Sub() F.BAbbruch.PerformClick()))
+                                    F.BStart.PerformClick()
+                                    F.BOK.PerformClick()
+                                End Sub
+
+            F.Anzeigen()
+
+            Assert.StartsWith(".", F.BS.List.Cast(Of FStackTestAnalysis.Info).First.UsedStackSize)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Whats_new_lists_the_versions_newest_first_and_shows_itself_later()
         Dim W As New fWhatsNew
         Dim Fenster As New Form

@@ -5,6 +5,7 @@ Imports System.Runtime.Remoting.Proxies
 ''' <summary>
 ''' A VC project of the IDE, as far as the extension asks it: FullName, Name, Save and
 ''' Properties.Item("Kind").Value; the proxy stands for the project, its properties and the property.
+''' Save writes the IDE's unsaved change: a comment at the end of the file.
 ''' </summary>
 Public Class IDEProjekt
     Inherits RealProxy
@@ -25,6 +26,7 @@ Public Class IDEProjekt
             Case "get_Properties" : Wert = New IDEProjekt(GetType(EnvDTE.Properties), Datei).GetTransparentProxy()
             Case "Item" : Wert = New IDEProjekt(GetType(EnvDTE.Property), Datei).GetTransparentProxy()
             Case "get_Value" : Wert = "VCProject"
+            Case "Save" : File.AppendAllText(Datei, "<!-- saved -->")
         End Select
         Return New ReturnMessage(Wert, Nothing, 0, Aufruf.LogicalCallContext, Aufruf)
     End Function

@@ -103,10 +103,10 @@ Public Class LogDataTests
 
     <Fact>
     Public Sub Value_records_go_to_their_channel_and_skip_unprinted_fields()
-        ' Flag 233: key 1, channel 1, timer, process 3, integer 77. Flag 2: key 2, channel 0, Single 2.
+        ' Flag 233: key 1, channel 1, timer, process 3, integer -77. Flag 2: key 2, channel 0, Single 2.
         Dim R1 As New List(Of Byte) From {233, 3}
         R1.AddRange(BitConverter.GetBytes(10000000L))
-        R1.AddRange(BitConverter.GetBytes(77))
+        R1.AddRange(BitConverter.GetBytes(-77))
         Dim R2 As New List(Of Byte) From {2}
         R2.AddRange(BitConverter.GetBytes(2.0F))
         cLogData.printProcess = True
@@ -114,9 +114,9 @@ Public Class LogDataTests
             Schnappschuss(1, 1, 43, 43, 24, R1.ToArray, 38, R2.ToArray)
             Dim L = Zeilen()
 
-            Assert.Equal({"[Proc3]1 77"}, L(1))
+            Assert.Equal({"[Proc3]1 -77"}, L(1))
             Assert.Equal({"2 2"}, L(0))
-            Assert.Equal({"[1][Proc3]1 77", "[0]2 2"}, L(-1))
+            Assert.Equal({"[1][Proc3]1 -77", "[0]2 2"}, L(-1))
         Finally
             cLogData.printProcess = False
         End Try

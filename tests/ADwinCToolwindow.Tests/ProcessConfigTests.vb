@@ -76,6 +76,10 @@ Public Class ProcessConfigTests
     Public Sub A_header_that_breaks_a_rule_is_refused_with_its_reason(ByVal Alt As String, ByVal Neu As String, ByVal Meldung As String)
         Dim C As cProcessConfig = cProcessConfig.New_Item(IDEProjekt.Neu("Proc", Header.Replace(Alt, Neu)))
         Assert.Equal(Meldung, Assert.Throws(Of Exception)(Function() C.Read_ProcessConfig()).Message)
+        ' An edit is not reported as written when the header could not be read.
+        C.Stacksize = 200
+        Assert.Throws(Of Exception)(Sub() C.Change_ProcessConfig())
+        Assert.True(C.hasChanges)
     End Sub
 
     <Fact>
