@@ -158,8 +158,9 @@ namespace ADwinC_DebugLog
                 // list, so results reach the shared buffers in arrival order. Ids are the last
                 // listed id plus one, so a task started while an older one is still listed waits
                 // for it.
-                while (currentThreadsIds.Contains(threadId - 1))
+                while (true)
                 {
+                    lock (currentThreadsIds) { if (!currentThreadsIds.Contains(threadId - 1)) break; }
                     sWait.SpinOnce();
                 }
 
@@ -204,11 +205,6 @@ namespace ADwinC_DebugLog
                         printLogs.AddRange(localLogs[-2]);
                     }
                 }
-            }
-            else
-            {
-                // De-synchronization, log is dropped and will retrigger log
-                LogData.newByteLog = false;
             }
 
             // Done with thread, remove from list
@@ -390,10 +386,9 @@ namespace ADwinC_DebugLog
                     sWait.SpinOnce();
                 }
 
-                // A new task starts on every pass while the flag stays set, so several
-                // InterpretPrintData calls can overlap. The ordering wait inside
-                // InterpretPrintData keeps their output in sequence.
-                Task.Run(() => InterpretPrintData());
+                // The flag stays set until a task finds no stretch queued, so each task is
+                // waited for before the next pass starts another.
+                Task.Run(() => InterpretPrintData()).Wait();
             }
         }
 
@@ -412,10 +407,10 @@ namespace ADwinC_DebugLog
             {
                 if (!Ui_T.Enabled) Ui_T.Start();
             }
-            else
+            else if (!PrintToFile_CB.Checked)
             {
-                // Unchecking the box stops the timer, and that also stops file writes, which are
-                // done on the same tick.
+                // File writes are done on the same tick, so the timer only stops when file output
+                // is off too.
                 Ui_T.Stop();
             }
         }
@@ -425,6 +420,7 @@ namespace ADwinC_DebugLog
             if (PrintToFile_CB.Checked)
             {
                 SelectLogSave();
+                if (!Ui_T.Enabled) Ui_T.Start();
             }
             else
             {
@@ -518,6 +514,11 @@ namespace ADwinC_DebugLog
         private void ClearChannel()
         {
             // Clear Channels
+            foreach (var item in logChannels)
+            {
+                item.Value.Dispose();
+                channelLabels[item.Key].Dispose();
+            }
             logChannels.Clear();
             channelLabels.Clear();
             DynamicTBP.Controls.Clear();
@@ -575,9 +576,7 @@ namespace ADwinC_DebugLog
             }
             order.Sort();
 
-            // The counter is a byte, so this loop relies on there being at most 256 channels, one
-            // for each byte id.
-            for (byte i = 0; i < order.Count; i++)
+            for (int i = 0; i < order.Count; i++)
             {
                 byte key = order[i];
                 logChannels[key].Location = new System.Drawing.Point(

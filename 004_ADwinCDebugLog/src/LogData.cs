@@ -154,6 +154,7 @@ namespace ADwinC_DebugLog
                         {
                             bufferOverflow = false;
                             newStart = true;
+                            readI = startRead;
                         }
                         processRunning = true;
                         break;
@@ -244,7 +245,8 @@ namespace ADwinC_DebugLog
 
             lock (Logs)
             {
-                if (Logs.Count == 0) { return false; }
+                // An empty queue clears newByteLog, so the decoder waits for the next stretch.
+                if (Logs.Count == 0) { newByteLog = false; return false; }
                 log = Logs.Dequeue();
             }
             // Read, Write and Length index this byte copy, 4 bytes per int.
@@ -252,11 +254,11 @@ namespace ADwinC_DebugLog
             Buffer.BlockCopy(log.LogsI, 0, value, 0, value.Length);
             if (log.Read == log.Write) { return false; }
             // The writer wrapped. Read 900, Write 60, Length 1000 decodes 900–999, then 20–59;
-            // Read 1000 decodes only 20–59.
+            // Read 1000 decodes only 20–59, Write 20 only 900–999.
             if (log.Write < log.Read)
             {//ring buffer end > starts
                 if (log.Read < log.Length) log.LoopValue(log.Read, log.Length, value, ref logsStr);
-                log.LoopValue(startRead, log.Write, value, ref logsStr);
+                if (log.Write > startRead) log.LoopValue(startRead, log.Write, value, ref logsStr);
             }
             else
             {//nur eine Seite im ringBuffer

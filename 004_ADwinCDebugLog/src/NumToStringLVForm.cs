@@ -83,7 +83,7 @@ namespace ADwinC_DebugLog
                     saveValues.Add(kvp);
                 }
                 //Values in file schreiben
-                using (var stream = System.IO.File.OpenWrite(SaveFileDialog.FileName))
+                using (var stream = System.IO.File.Create(SaveFileDialog.FileName))
                 {
                     var formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
                     formatter.Serialize(stream, saveValues);

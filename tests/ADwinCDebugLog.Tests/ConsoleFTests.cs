@@ -186,6 +186,26 @@ namespace ADwinCDebugLog.Tests
         }
 
         [Fact]
+        public void FileOutputGoesOnWithoutThePanes()
+        {
+            Device(1, true);
+            byte[] a = Rec(3, 1, 0, "Hi");
+            Data248(1, 1, a);
+            WithConsole(f =>
+            {
+                Field<SaveFileDialog>(f, "PrintFile_SFD").InitialDirectory = Dir;
+                Answer(true);
+                Find<CheckBox>(f, "PrintToFile_CB").Checked = true;
+                string file = Field<string>(f, "currentLogFile");
+                Pick(f, 1);
+                Assert.True(Until(() => File.Exists(file)));
+                Find<CheckBox>(f, "PrintToLog_CB").Checked = false;
+                Data248(1, 1, a, Rec(3, 1, 0, "Ho"));
+                Assert.True(Until(() => File.ReadAllLines(file).Length == 2));
+            });
+        }
+
+        [Fact]
         public void ClearEmptiesThePanes()
         {
             Device(1, true);
@@ -198,6 +218,28 @@ namespace ADwinCDebugLog.Tests
                 Wait(600);
                 Assert.Empty(Pane(f, 1));
                 Assert.Empty(Pane(f, 2));
+            });
+        }
+
+        [Fact]
+        public void OneDecodeTaskRunsAtATime()
+        {
+            Device(1, true);
+            Data248(1, 1, Rec(1, 1, 0, "one"));
+            WithConsole(f =>
+            {
+                Pick(f, 1);
+                Assert.True(Until(() => Pane(f, 1).Length == 1));
+                // The flag stays set while a decode task waits for the stretch queue; the pool
+                // has threads to spare for any further task.
+                System.Threading.ThreadPool.SetMinThreads(16, 16);
+                lock (typeof(LogData).GetField("Logs", BindingFlags.Static | BindingFlags.NonPublic).GetValue(null))
+                {
+                    var held = System.Diagnostics.Stopwatch.StartNew();
+                    while (held.ElapsedMilliseconds < 1500) LogData.newByteLog = true;
+                }
+                Wait(500);
+                Assert.Equal(1, Field<int>(f, "maxThreads"));
             });
         }
 

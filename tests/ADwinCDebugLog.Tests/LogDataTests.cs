@@ -42,6 +42,15 @@ namespace ADwinCDebugLog.Tests
         }
 
         [Fact]
+        public void WrapEndingAtTheRingStartDecodesOnlyTheEnd()
+        {
+            byte[] a = Rec(1, 1, 0, "A"), b = Rec(1, 1, 0, "B");
+            Assert.Equal(new[] { "A" }, Snapshot(1, 36, 36, a)[1]);
+            // The writer filled the ring up to its end and stands at byte 20 again.
+            Assert.Equal(new[] { "B" }, Snapshot(1, 20, 52, a, b)[1]);
+        }
+
+        [Fact]
         public void TimeJumpMarksOverflowUntilTheNextStart()
         {
             byte[] a = Rec(1, 1, 0, "a"), b = Rec(1, 1, 21474836, "b"), c = Rec(1, 1, 21474836, "c"), d = Rec(1, 1, 42949673, "d");
