@@ -93,7 +93,7 @@ Public Class FHilfe
                 UcSuche1.Init(HilfeInfo.Infos)
                 UcBefehle1.Init()
             Else
-                Fehlermeldung("Error loading Help-File" & vbCrLf & Hilfedatei & vbCrLf & vbCrLf & IO.Directory.GetCurrentDirectory)
+                Fehlermeldung("Error loading Help-File" & vbCrLf & Hilfedatei & vbCrLf & vbCrLf & IO.Path.GetDirectoryName(CHMDatei))
                 Aktuelle_Hilfedatei = ""
                 Return False
             End If
@@ -384,10 +384,10 @@ Public Class FHilfe
 
     ''' <summary>
     ''' Both handlers of OpenInNewEditor run: one raises the local event, this one forwards the
-    ''' request over IPC.
+    ''' request over IPC, when there is a server (none with "/R").
     ''' </summary>
     Private Sub UcBrowser1_OpenInNewEditor(ByVal owner As Control, ByVal S As String, ByVal Parameter As String) Handles UcBrowser1.OpenInNewEditor
-        IPC_Server.IPC_Open_Example(S, Parameter)
+        If IPC_Server IsNot Nothing Then IPC_Server.IPC_Open_Example(S, Parameter)
     End Sub
 
     Private Sub TimerWatchdog_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerWatchdog.Tick

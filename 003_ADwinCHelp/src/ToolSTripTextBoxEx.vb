@@ -58,8 +58,7 @@ Public Class ToolSTripTextBoxEx
     ''' <remarks></remarks>
     Protected Overrides Function ProcessCmdKey(ByRef m As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
 
-        ' The base result is ignored.
-        MyBase.ProcessCmdKey(m, keyData)
+        Dim Behandelt As Boolean = MyBase.ProcessCmdKey(m, keyData)
         ESC_Gedrueckt = keyData = Keys.Escape
         Try
             If keyData = Keys.Escape Then
@@ -71,8 +70,8 @@ Public Class ToolSTripTextBoxEx
 
         End Try
 
-        ' Every command key is reported as handled.
-        Return True
+        ' Escape is reported as handled; any other key as the base class handled it.
+        Return Behandelt OrElse keyData = Keys.Escape
     End Function
 #End Region
 End Class

@@ -22,11 +22,12 @@ Public Class cADwinRendererWebBrowser
         ' to ADwinRenderFarbe. For height 25 it spans 0 to 50.
         Dim brush As System.Drawing.Drawing2D.LinearGradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New System.Drawing.PointF(0, 0), New System.Drawing.PointF(0, e.AffectedBounds.Height * 2), System.Drawing.Color.White, ADwinRenderFarbe)
         e.Graphics.FillRectangle(brush, e.AffectedBounds)
+        brush.Dispose()
 
         Dim r As RectangleF = e.AffectedBounds
         ' A light 3-pixel band with a dark line on top forms the baseline the tabs stand on.
-        e.Graphics.FillRectangle(New SolidBrush(SystemColors.ControlLightLight), 0, r.Height - 3, r.Width, r.Height)
-        e.Graphics.DrawLine(New Pen(SystemColors.ControlDark), 0, r.Height - 3, r.Width, r.Height - 3)
+        e.Graphics.FillRectangle(SystemBrushes.ControlLightLight, 0, r.Height - 3, r.Width, r.Height)
+        e.Graphics.DrawLine(SystemPens.ControlDark, 0, r.Height - 3, r.Width, r.Height - 3)
         MyBase.OnRenderToolStripBackground(e)
     End Sub
 
@@ -59,7 +60,11 @@ Public Class cADwinRendererWebBrowser
 
 
         ''Die Plus Taste nicht beachten
-        If CType(e.Item, ClassBrowserButton).isPlusButton Then Exit Sub
+        If CType(e.Item, ClassBrowserButton).isPlusButton Then
+            bru.Dispose()
+            pth.Dispose()
+            Exit Sub
+        End If
 
         ' Tabs moved to the overflow list are drawn as a rounded rectangle instead of a tab shape.
         If e.Item.IsOnOverflow = False Then
@@ -72,7 +77,8 @@ Public Class cADwinRendererWebBrowser
             Dim reg As Region = New Region(pth)
             ' Only the checked tab is filled; the others get an outline only.
             If btn.Checked Then e.Graphics.FillRegion(bru, reg)
-            e.Graphics.DrawLines(New Pen(SystemColors.ControlDark), Reiter)
+            reg.Dispose()
+            e.Graphics.DrawLines(SystemPens.ControlDark, Reiter)
         Else
             '' Die Aufklapp-Liste
             Dim Breite As Integer = r.Width
@@ -82,20 +88,25 @@ Public Class cADwinRendererWebBrowser
             pth.AddPolygon(Reiter)
             Dim reg As Region = New Region(pth)
             If btn.Checked Then e.Graphics.FillRegion(bru, reg)
+            reg.Dispose()
 
-            e.Graphics.DrawLines(New Pen(SystemColors.ControlDark), Reiter)
+            e.Graphics.DrawLines(SystemPens.ControlDark, Reiter)
 
         End If
+        bru.Dispose()
+        pth.Dispose()
 
     End Sub
 
     Protected Overrides Sub OnRenderItemText(ByVal e As System.Windows.Forms.ToolStripItemTextRenderEventArgs)
 
         Dim btn As ClassBrowserButton = e.Item
+        Dim Schrift As Font = Nothing
 
         If btn.Checked = False Then
             e.TextColor = Color.FromArgb(0, 100, 100, 100)
-            e.TextFont = New Font(e.TextFont, FontStyle.Regular)
+            Schrift = New Font(e.TextFont, FontStyle.Regular)
+            e.TextFont = Schrift
         Else
         End If
 
@@ -107,6 +118,7 @@ Public Class cADwinRendererWebBrowser
                        TextFormatFlags.VerticalCenter
 
         MyBase.OnRenderItemText(e)
+        If Schrift IsNot Nothing Then Schrift.Dispose()
 
         Dim r As RectangleF = e.Item.Bounds
 
@@ -117,7 +129,9 @@ Public Class cADwinRendererWebBrowser
             ' Without an image, a bold "v" marks the overflow button.
             e.Graphics.DrawImage(OverFlowButton, New PointF(0, 5))
         Else
-            e.Graphics.DrawString("v", New Font("Microsoft Sans Serif", 10, FontStyle.Bold), System.Drawing.Brushes.Black, 0, 0)
+            Using Schrift As New Font("Microsoft Sans Serif", 10, FontStyle.Bold)
+                e.Graphics.DrawString("v", Schrift, System.Drawing.Brushes.Black, 0, 0)
+            End Using
         End If
 
         MyBase.OnRenderOverflowButtonBackground(e)

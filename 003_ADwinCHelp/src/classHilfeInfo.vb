@@ -110,6 +110,7 @@ Public Class classHilfeInfo
         ' Returning here leaves a log file from an earlier run in place.
         If Abbruch Then
             MessageBox.Show("Die Erzeugung der Indexdatei wurde abgbrochen", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            FormHilfeInfo.Close()
             Return False
         End If
 
@@ -124,6 +125,7 @@ Public Class classHilfeInfo
         If FormHilfeInfo.TBInfo.Text.Trim <> "" Then
             IO.File.WriteAllText(Logpfad, FormHilfeInfo.TBInfo.Text)
         End If
+        FormHilfeInfo.Close()
 
         Return True
 
@@ -134,10 +136,10 @@ Public Class classHilfeInfo
     ''' loaded object.
     ''' </summary>
     Private Sub Laden(ByVal Dateiname As String, ByRef Z As cInfos)
-        Dim fs As New FileStream(Dateiname, FileMode.Open, FileAccess.Read)
-        Dim serializer As New XmlSerializer(GetType(cInfos))
-        Z = CType(serializer.Deserialize(fs), cInfos)
-        fs.Close()
+        Using fs As New FileStream(Dateiname, FileMode.Open, FileAccess.Read)
+            Dim serializer As New XmlSerializer(GetType(cInfos))
+            Z = CType(serializer.Deserialize(fs), cInfos)
+        End Using
     End Sub
 
     Private Sub Speichern(ByVal Dateiname As String, ByRef Z As cInfos)
@@ -203,7 +205,12 @@ Public Class classHilfeInfo
 
         Dim Datei As String = System.IO.Path.ChangeExtension(Hilfedatei, ".chmi")
         If IO.File.Exists(Datei) Then
-            Laden(Datei, Infos)
+            ' A file that cannot be read, such as one of an older format, fails like a missing one.
+            Try
+                Laden(Datei, Infos)
+            Catch ex As Exception
+                Return False
+            End Try
             Me.Hilfedatei = Hilfedatei
             Return True
         Else

@@ -63,7 +63,7 @@ Module mGlobal
     ''' backslash added. All others become "its:" URLs into the help file.
     ''' </summary>
     Public Function Webaufruf_zusammenbauen(ByVal Datei As String) As String
-        If Datei.ToUpper.IndexOf("#ADwinDir#".ToUpper) > 1 Then
+        If Datei.ToUpper.IndexOf("#ADwinDir#".ToUpper) > -1 Then
             Dim dir As String = ADwinSystem.GetBtlDirectory
             If dir.EndsWith("\") = False Then dir = dir & "\"
             Datei = Datei.ToUpper.Replace("#ADwinDir#".ToUpper, dir)

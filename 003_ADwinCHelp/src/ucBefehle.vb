@@ -181,6 +181,10 @@ Public Class ucBefehle
             Sprache = "eng.htm"
         End If
         TC.TabPages.Clear()
+        ' The removed tabs go with their browsers.
+        For Each E As cEintrag In Eintraege
+            E.TabPage.Dispose()
+        Next
         Eintraege.Clear()
         If AH.ToUpper.StartsWith("ADBASIC") Then
             Me.Tab_Anlegen("Gold", "ADbasic_Gold-Alpha_" & Sprache, "ADbasic_Gold-Thema_" & Sprache, "")

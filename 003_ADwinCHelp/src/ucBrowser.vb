@@ -219,6 +219,13 @@ Partial Public Class ucBrowser
                         Else
                             NewCheckedItem = CType(Me.TSBrowser.Items(Index - 1), ClassBrowserButton)
                         End If
+                        ' The plus button is no tab: the tab past it is taken, or, past the end,
+                        ' the tab before the closed one.
+                        If NewCheckedItem.isPlusButton Then
+                            Dim Nachbar As Integer = 2 * Me.TSBrowser.Items.IndexOf(NewCheckedItem) - Index
+                            If Nachbar >= Me.TSBrowser.Items.Count Then Nachbar = Index - 1
+                            NewCheckedItem = CType(Me.TSBrowser.Items(Nachbar), ClassBrowserButton)
+                        End If
 
                         ClassBrowserButton.Webbrowser.Parent = Nothing
                         Me.TSBrowser.Items.Remove(ClassBrowserButton)

@@ -5,6 +5,8 @@
 Public Class ucIndex
 
     Private Info As classHilfeInfo.cInfos
+    ''' <summary>The entries whose reference is being followed, so that a cycle ends.</summary>
+    Private Verweiskette As New List(Of classHilfeInfo.cInfos.cIndexInfo)
 
     ''wird ausgelöst, wenn im Index ein Knoten aktiviert wurde
     Public Event doNavigate(ByVal UrlString As String)
@@ -31,14 +33,16 @@ Public Class ucIndex
             ''Eine .htm Datei wurde ausgewählt
             Dim I As classHilfeInfo.cInfos.cIndexInfo = LB.SelectedItem
             ' An entry without ".htm" names another index entry. Selecting that entry raises this
-            ' handler again, so the chain ends at a page.
+            ' handler again, so the chain ends at a page, or at an entry already in the chain.
             If I.Datei.IndexOf(".htm") >= 0 Then
                 ''Der Aufruf einer htm Datei aus dem Index heraus beinhaltet auch schon 
                 ''den Aufruf der passenden Seite eines Registerbaumes!
                 RaiseEvent doNavigate(Webaufruf_zusammenbauen(I.Datei))
 
-            Else
+            ElseIf Not Verweiskette.Contains(I) Then
+                Verweiskette.Add(I)
                 Eintrag_suchen_und_markieren(I.Datei)
+                Verweiskette.Remove(I)
             End If
 
         End If

@@ -102,6 +102,8 @@ Public Class ucSuche
         ' Counts highlights over all words; the total is written to Me.Text.
         Dim z As Integer = 0
         For Each Suchstring As String In AlleWoerter
+            ' Repeated spaces give empty parts, which are skipped as in Suchen.
+            If Suchstring = "" Then Continue For
             Dim r As IHTMLTxtRange
             Dim found As Boolean
 
@@ -170,7 +172,9 @@ Public Class ucSuche
             Dim WB As WebBrowser = Nothing
             RaiseEvent getWebbrowser(WB)
             If WB Is Nothing Then Exit Sub
-            ' Attached before Navigate so that the completion of this page is caught.
+            ' Attached before Navigate so that the completion of this page is caught; once, even
+            ' when an earlier page from the list has not completed yet.
+            RemoveHandler WB.DocumentCompleted, AddressOf WebbrowserAnzeige_DocumentCompleted
             AddHandler WB.DocumentCompleted, AddressOf WebbrowserAnzeige_DocumentCompleted
             WB.Navigate(Webaufruf_zusammenbauen(HelpIC.HTMLDatei))
 

@@ -43,6 +43,25 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub Index_entries_that_name_each_other_end_the_jump()
+        Dim I As New Info
+        I.IndexInfos.AddRange({New Info.cIndexInfo("A", "B", 1), New Info.cIndexInfo("B", "A", 1)})
+        Assert.Equal("A", H.UI(Function()
+                                   Using U As New ucIndex
+                                       U.CreateControl()
+                                       U.Init(I)
+                                       U.LB.SelectedIndex = 0
+                                       Return CType(U.LB.SelectedItem, Info.cIndexInfo).Titel
+                                   End Using
+                               End Function))
+    End Sub
+
+    <Fact>
+    Public Sub Page_in_the_install_folder_is_no_help_page()
+        Assert.DoesNotContain("#ADWINDIR#", mGlobal.Webaufruf_zusammenbauen("#ADwinDir#Doc\a.pdf").ToUpper)
+    End Sub
+
+    <Fact>
     Public Sub Job4_search_lists_pages_with_all_words_and_whole_words_only_on_request()
         Dim Suche As Func(Of String, Boolean, String) =
             Function(Text, Ganz) H.UI(Function()
@@ -94,6 +113,15 @@ Public Class JobTests
                  Maus(Neu, Neu.ImageRect.X + 2, Neu.ImageRect.Y + 2)
                  Assert.Equal(n, Reiter().Count)
                  Assert.True(B.aktueller_Button IsNot Nothing AndAlso B.aktueller_Button IsNot Neu)
+                 ' The first tab the overflow moves to the front lands ahead of the plus button:
+                 ' closed there, a tab stays checked.
+                 For i As Integer = 1 To 15
+                     Plus.PerformClick()
+                     If B.TSBrowser.Items(0) Is B.aktueller_Button Then Exit For
+                 Next
+                 Assert.Same(Plus, B.TSBrowser.Items(1))
+                 B.doClose(B.aktueller_Button)
+                 Assert.NotNull(B.aktueller_Button)
                  ' More tabs than the strip holds: one picked from the overflow list moves to the front.
                  For i As Integer = 1 To 15
                      Plus.PerformClick()
@@ -128,6 +156,15 @@ Public Class JobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Text_box_leaves_keys_but_Escape_to_normal_handling()
+        Dim Taste As MethodInfo = GetType(ToolSTripTextBoxEx).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim Behandelt As Func(Of Keys, Boolean) = Function(K) H.UI(Function() CBool(Taste.Invoke(New ToolSTripTextBoxEx, {New Message, K})))
+        Assert.False(Behandelt(Keys.Enter))
+        Assert.False(Behandelt(Keys.Control Or Keys.C))
+        Assert.True(Behandelt(Keys.Escape))
+    End Sub
+
     Private Shared Sub Maus(ByVal Reiter As ClassBrowserButton, ByVal X As Integer, ByVal Y As Integer)
         GetType(ClassBrowserButton).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Reiter, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
     End Sub
@@ -149,5 +186,20 @@ Public Class JobTests
         Finally
             RemoveHandler H.Ext.Open_Example, Handler
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub Example_opened_with_R_start_has_no_server_to_go_to()
+        ' Started with "/R", the program has no IPC server.
+        H.UI(Sub()
+                 Dim Server As cIPC = mGlobal.IPC_Server
+                 mGlobal.IPC_Server = Nothing
+                 Try
+                     Dim Ereignis = CType(GetType(ucBrowser).GetField("OpenInNewEditorEvent", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(H.F.UcBrowser1), [Delegate])
+                     Ereignis.DynamicInvoke(H.F.UcBrowser1, "Par_1 = 1" & vbCrLf, "Beispiel1")
+                 Finally
+                     mGlobal.IPC_Server = Server
+                 End Try
+             End Sub)
     End Sub
 End Class
