@@ -422,12 +422,12 @@ namespace ADwinC_DebugLog
                     time = BitConverter.ToUInt64(values, i + 3);
                     fVal = BitConverter.ToSingle(values, i + 11);
                     i += 15;
-                    ulong timeDeff = (time - lastTime);
+                    ulong timeDiff = (time - lastTime);
                     lastTime = time;
                     // A gap over 21474836 steps (about 2.1 sec) sets the flag; a time going
                     // backwards wraps the unsigned difference and sets it too. Only a new start
                     // clears it. Each such gap counts for the statistics printed at closing.
-                    if (timeDeff > 21474836) { bufferOverflow = true; bufferOverflowCount++; }
+                    if (timeDiff > 21474836) { bufferOverflow = true; bufferOverflowCount++; }
                 }
                 else if (values[i] == 0x0B)
                 {//float value gefunden
