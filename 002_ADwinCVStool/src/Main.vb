@@ -116,7 +116,7 @@ Module Main
 #Region "Error Constants"
 
     'Allgemein
-    Private Const err_AL0001_NoTranfsferedArguments = ": error AL0001: "
+    Private Const err_AL0001_NoTransferredArguments = ": error AL0001: "
 
     'AnalyzeArguments
     Private Const err_AL0101_PathNotExists As String = ": error AL0101: "
@@ -171,7 +171,7 @@ Module Main
     Private Const err_GE0803_NoSystemFunctions As String = ": error GE0803: "
     Private Const err_GE0804_NoAdwinHL As String = ": error GE0804: "
     Private Const err_GE0805_NoAdwinWrapper As String = ": error GE0805: "
-    Private Const err_GE0806_NoDegbugLog As String = ": error GE0806: "
+    Private Const err_GE0806_NoDebugLog As String = ": error GE0806: "
     Private Const err_GE0806_NoADwinDataC As String = ": error GE0807: "
 
     'Insert_ProcessConfigDatas
@@ -253,7 +253,7 @@ Module Main
         Try
             ' The empty check sits inside Try so its message reaches stderr with exit code 2.
             If args.Count = 0 Then
-                Throw New Exception(My.Application.Info.Title & err_AL0001_NoTranfsferedArguments &
+                Throw New Exception(My.Application.Info.Title & err_AL0001_NoTransferredArguments &
                                     " No parameters passed when the program is called!")
             End If
 
@@ -279,7 +279,7 @@ Module Main
 
                     ' The build folder must exist before Get_ModesByADwinSettings writes
                     ' ADwinModes.txt into it and before object paths are derived from it.
-                    Create_BuilDirectory(MakefileDatas, ProjectDatas)
+                    Create_BuildDirectory(MakefileDatas, ProjectDatas)
                     Read_ProjectRessources(MakefileDatas, ProjectDatas)
                     Get_PathsThroughRegistryKey(KeyPfad_Registry, KeyName_Registry, MakefileDatas, ProjectDatas)
                     Get_SourceDatasAndIncludePathsByProjectFile(MakefileDatas, ProjectDatas)
@@ -597,7 +597,7 @@ Module Main
     ''' </summary>
     ''' <param name="ProjectDatas"></param>
     ''' <remarks></remarks>
-    Private Sub Create_BuilDirectory(ByRef MakefileDatas As cMakefileDatas, ByRef ProjectDatas As cProjectDatas)
+    Private Sub Create_BuildDirectory(ByRef MakefileDatas As cMakefileDatas, ByRef ProjectDatas As cProjectDatas)
         ' The build folder is always "build" under the project folder. BUILD_DIR in the makefile
         ' repeats this path and must stay in sync.
         MakefileDatas.m_Path_BuildedDatas = IO.Path.Combine(ProjectDatas.m_Path_Project, "build")
@@ -719,7 +719,7 @@ Module Main
         Dim tmpDirname As String = Nothing
         Dim tmpString As String = Nothing
 
-        Dim doesInsPathAlreadyExists As Boolean
+        Dim doesIncPathAlreadyExists As Boolean
         Dim ProcessHExists As Boolean = False
         Dim ProcessConfigHExists As Boolean = False
         Dim ProcessCppExists As Boolean = False
@@ -730,7 +730,7 @@ Module Main
         Dim Inc_Paths As List(Of String) = MakefileDatas.m_ProjectReader.GetIncludePaths
 
         For Each hFile As String In H_Files
-            doesInsPathAlreadyExists = False
+            doesIncPathAlreadyExists = False
 
             tmpDirname = Path.GetDirectoryName(hFile) 'Ordnerpfad der Datei (ohne Dateiname)
 
@@ -746,13 +746,13 @@ Module Main
             For Each IncPath As String In MakefileDatas.m_List_IncludePathsForCompiler
                 If checkPathsRelativeToProject = True And ("$(PROJ_PATH)\" & tmpDirname) = IncPath _
                     Or checkPathsRelativeToProject = False And tmpDirname = IncPath Then
-                    doesInsPathAlreadyExists = True
+                    doesIncPathAlreadyExists = True
                     Exit For
                 End If
             Next
 
-            If doesInsPathAlreadyExists = True Then
-                doesInsPathAlreadyExists = False
+            If doesIncPathAlreadyExists = True Then
+                doesIncPathAlreadyExists = False
             Else
                 If checkPathsRelativeToProject = True Then
                     ' The header "inc\Process.h" gives "$(PROJ_PATH)\inc", the same string the
@@ -1350,7 +1350,7 @@ Module Main
         strBuilder.AppendLine("PROJ_NAME = " & ProjectDatas.m_Name_Project)
         strBuilder.AppendLine("PROJ_PATH = " & ProjectDatas.m_Path_Project)
         strBuilder.AppendLine("PROJ_CNF_PATH = $(PROJ_PATH)\" & MakefileDatas.m_Path_ProcessConfigH)
-        ' Must match Create_BuilDirectory, which creates "build" under the project folder.
+        ' Must match Create_BuildDirectory, which creates "build" under the project folder.
         strBuilder.AppendLine("BUILD_DIR = $(PROJ_PATH)\build")
         strBuilder.AppendLine("")
 
