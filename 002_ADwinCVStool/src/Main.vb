@@ -172,7 +172,7 @@ Module Main
     Private Const err_GE0804_NoAdwinHL As String = ": error GE0804: "
     Private Const err_GE0805_NoAdwinWrapper As String = ": error GE0805: "
     Private Const err_GE0806_NoDebugLog As String = ": error GE0806: "
-    Private Const err_GE0806_NoADwinDataC As String = ": error GE0807: "
+    Private Const err_GE0807_NoADwinDataC As String = ": error GE0807: "
 
     'Insert_ProcessConfigDatas
     Private Const err_GE0901_InvalidCompilerOptimization As String = ": error GE0901: "
@@ -854,7 +854,7 @@ Module Main
         Dim Line As String = Nothing
         Dim Value As String = Nothing
         Dim sb_ModeSettings As New StringBuilder
-        Dim ConfigSettingsAreEqual() As String
+        Dim ConfigSettingsLines() As String
         Dim ConfigStatusSettings() As String
         Dim Compare As Boolean = True
 
@@ -867,8 +867,8 @@ Module Main
         End If
 
         'Einlesen der Datei Zeile für Zeile
-        ConfigSettingsAreEqual = IO.File.ReadAllLines(IO.Path.Combine(ProjectDatas.m_Path_Project, Name_ADwinSettings))
-        For Each Line In ConfigSettingsAreEqual
+        ConfigSettingsLines = IO.File.ReadAllLines(IO.Path.Combine(ProjectDatas.m_Path_Project, Name_ADwinSettings))
+        For Each Line In ConfigSettingsLines
             Line = Line.Trim
 
             Select Case True
