@@ -104,10 +104,10 @@ namespace ADwinC_DebugLog
         public static bool ReadLog()
         {//liest Logs aus dem ADwin Speicher und stellt diese in die Warteschlange (wenn vorhanden)
             ADwinSystem system = adwin;
-            int[] interpreter;
+            int[] snapshot;
             try
             {
-                interpreter = system.Datas[248].GetAsInt32();/*hole array vom ADwin*/
+                snapshot = system.Datas[248].GetAsInt32();/*hole array vom ADwin*/
             }
             catch (ADwinSystemException)
             {
@@ -116,7 +116,7 @@ namespace ADwinC_DebugLog
             lock (readLogs)
             {
                 // A snapshot of the device picked before is dropped.
-                if (system == adwin) readLogs.Enqueue(interpreter);
+                if (system == adwin) readLogs.Enqueue(snapshot);
             }
             newIntLog = true;
             return true;
