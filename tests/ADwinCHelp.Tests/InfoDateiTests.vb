@@ -1,7 +1,7 @@
 Imports ADwinCHelp
 Imports Info = ADwinCHelp.classHilfeInfo.cInfos
 
-''' <summary>Job 7, the info file built from the help's source files, and the rules it reads them by.</summary>
+''' <summary>The info file built from the help's source files, and the rules it reads them by.</summary>
 <Collection("Hilfe")>
 Public Class InfoDateiTests
     Implements IDisposable
@@ -36,7 +36,7 @@ Public Class InfoDateiTests
     End Sub
 
     <Fact>
-    Public Sub Job7_InfoDatei_Erzeugen_runs_the_build_and_a_cancelled_build_leaves_no_file()
+    Public Sub InfoDatei_Erzeugen_runs_the_build_and_a_cancelled_build_leaves_no_file()
         ' Mono's browser never completes a page, so the HTML pass (the second stage) waits until
         ' it is cancelled from the progress window, as a user would.
         Dim Fortschritt As New List(Of String)

@@ -2,7 +2,7 @@ Imports IPC_ADwinCHelp.IPC_ADwinCHelp
 Imports ADwinCHelp
 
 <Collection("Hilfe")>
-Public Class Job1Tests
+Public Class IpcTests
     Private ReadOnly H As HelpFixture
     Public Sub New(ByVal H As HelpFixture)
         Me.H = H

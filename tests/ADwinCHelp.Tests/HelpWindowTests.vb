@@ -2,9 +2,9 @@ Imports System.Reflection
 Imports ADwinCHelp
 Imports Info = ADwinCHelp.classHilfeInfo.cInfos
 
-''' <summary>Jobs 2 to 6 and 8 on the help window of the fixture, with the sample help file.</summary>
+''' <summary>The help window of the fixture, with the sample help file.</summary>
 <Collection("Hilfe")>
-Public Class JobTests
+Public Class HelpWindowTests
     Private ReadOnly H As HelpFixture
     Public Sub New(ByVal H As HelpFixture)
         Me.H = H
@@ -18,7 +18,7 @@ Public Class JobTests
     End Property
 
     <Fact>
-    Public Sub Job2_contents_click_opens_topic_and_collapses_and_expands_all()
+    Public Sub Contents_click_opens_topic_and_collapses_and_expands_all()
         H.UI(Sub()
                  Dim TV As TreeView = H.F.UcInhalt1.TV
                  TV.SelectedNode = TV.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Funktionen").Nodes(0)
@@ -32,7 +32,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job3_index_types_ahead_and_see_also_jumps_to_its_target()
+    Public Sub Index_types_ahead_and_see_also_jumps_to_its_target()
         Dim Gewaehlt As Func(Of String) = Function() CType(H.F.UcIndex1.LB.SelectedItem, Info.cIndexInfo).Titel
         H.UI(Sub() H.F.UcIndex1.TBSuche.Text = "pin")
         Assert.Equal("Pinbelegung", H.UI(Gewaehlt))
@@ -62,7 +62,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job4_search_lists_pages_with_all_words_and_whole_words_only_on_request()
+    Public Sub Search_lists_pages_with_all_words_and_whole_words_only_on_request()
         Dim Suche As Func(Of String, Boolean, String) =
             Function(Text, Ganz) H.UI(Function()
                                           Dim S As ucSuche = H.F.UcSuche1
@@ -78,7 +78,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job5_commands_tabs_take_their_pages_and_ica_links_open_the_pin_window()
+    Public Sub Commands_tabs_take_their_pages_and_ica_links_open_the_pin_window()
         Dim Basis As String = "its:" & H.Hilfedatei & "::/"
         H.UI(Sub()
                  Dim B As ucBefehle = H.F.UcBefehle1
@@ -97,7 +97,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job6_browser_tabs_plus_close_and_overflow()
+    Public Sub Browser_tabs_plus_close_and_overflow()
         H.UI(Sub()
                  Dim B As ucBrowser = H.F.UcBrowser1
                  Dim Reiter As Func(Of List(Of ClassBrowserButton)) = Function() B.TSBrowser.Items.OfType(Of ClassBrowserButton).Where(Function(x) Not x.isPlusButton).ToList
@@ -170,7 +170,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job8_OpenExample_link_is_not_loaded_and_the_example_goes_to_the_IDE()
+    Public Sub OpenExample_link_is_not_loaded_and_the_example_goes_to_the_IDE()
         Dim Empfangen As String = Nothing
         Dim Handler As IPC_ADwinC.IPC_ADwinC.Open_ExampleEventHandler = Sub(T, P) Empfangen = T & "|" & P
         AddHandler H.Ext.Open_Example, Handler

@@ -5,7 +5,7 @@ Imports System.Threading
 ''' watchdog once no extension answers under that ID.
 ''' </summary>
 <Collection("Hilfe")>
-Public Class Job1ProcessTests
+Public Class IpcProcessTests
     Private ReadOnly H As HelpFixture
     Public Sub New(ByVal H As HelpFixture)
         Me.H = H
