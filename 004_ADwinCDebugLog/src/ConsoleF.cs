@@ -175,7 +175,7 @@ namespace ADwinC_DebugLog
                         {
                             // Only keys from 0 to 255 can be stored under a byte channel id.
                             // Negative keys are collections handled separately below.
-                            if ((item.Key < 0) || (item.Key > 255)) continue;
+                            if ((item.Key < 0) || (item.Key > byte.MaxValue)) continue;
 
                             if (!uiLogs.ContainsKey((byte)item.Key))
                             {

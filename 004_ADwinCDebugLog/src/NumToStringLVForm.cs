@@ -36,7 +36,7 @@ namespace ADwinC_DebugLog
             InitializeComponent();
             DebugType_CB.DataSource = Enum.GetValues(typeof(LogData.DebugType));
             // Index 2 is DebugType.String, the starting value of LogData.DBT.
-            DebugType_CB.SelectedIndex = 2;
+            DebugType_CB.SelectedIndex = (int)LogData.DebugType.String;
         }
 
         /// <summary>
