@@ -100,7 +100,7 @@ Public NotInheritable Class CompileCommand
                 Dim ProjekFullName As String = ContainingProject.FileName
                 'Nur kompilieren, wenn die C-Datei im Editor das ausgewählte Projekt ist.
                 For Each item As EnvDTE.SelectedItem In selectedItem.Collection
-                    Dim Prozessorname As String = ""
+                    Dim Datei As String = ""
                     If TypeOf (item.ProjectItem) Is EnvDTE.ProjectItem Then
                         ' FileNames is 1-based; index 1 is the item's path, compared with the
                         ' full path of the open document.
@@ -110,7 +110,7 @@ Public NotInheritable Class CompileCommand
                         If OpenedFileFullNmame = projectItemName Then
                             ' The check uses the project file of the open document, not of the
                             ' selected item.
-                            If Not (isAdwinProject(ProjekFullName, Prozessorname, Nothing)) Then Return
+                            If Not (isAdwinProject(ProjekFullName, Datei, Nothing)) Then Return
                         Else
                             Return
                         End If

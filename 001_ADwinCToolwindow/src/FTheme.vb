@@ -26,12 +26,12 @@ Public Class FTheme
         TF = New cThemeFarben
         TF2 = New cThemeFarben
 
-        Dim MeStyp = GetType(Microsoft.VisualStudio.PlatformUI.EnvironmentColors)
-        Dim props = MeStyp.GetProperties()
+        Dim EnvironmentColorsTyp = GetType(Microsoft.VisualStudio.PlatformUI.EnvironmentColors)
+        Dim props = EnvironmentColorsTyp.GetProperties()
         For Each pr In props
             ' EnvironmentColors properties are static, so the target object passed here is
             ' ignored.
-            Dim ItemKey = pr.GetValue(MeStyp)
+            Dim ItemKey = pr.GetValue(EnvironmentColorsTyp)
             Try
 
                 Dim c = VSColorTheme.GetThemedColor(ItemKey)

@@ -64,8 +64,8 @@ Class InfoBarService
             End If
             Dim nachricht As InfoBarTextSpan = New InfoBarTextSpan(message, False)
             Dim ActionItem = New InfoBarHyperlink("Show the Debug Error Toolbar", "Show the Debug Error Toolbar")
-            Dim ActionItem1 = New InfoBarHyperlink("Yes", "yes")
-            Dim ActionItem2 = New InfoBarHyperlink("No", "no")
+            Dim ActionItemYes = New InfoBarHyperlink("Yes", "yes")
+            Dim ActionItemNo = New InfoBarHyperlink("No", "no")
             Dim textSpans As InfoBarTextSpan() = {nachricht}
             ' Only this hyperlink goes into the model, so it is the only link the bar shows.
             Dim actionItems As InfoBarActionItem() = {ActionItem}

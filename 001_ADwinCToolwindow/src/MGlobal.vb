@@ -187,33 +187,33 @@ Module MGlobal
     ''' </summary>
     Public Function isAdwinProject(ByVal Project As String, ByRef Datei As String, Optional ByRef projectObj As EnvDTE.Project = Nothing) As Boolean
         Dim vsSolution As EnvDTE.Solution
-        Dim projects__1 As EnvDTE.Projects
-        Dim project__2 As EnvDTE.Project
+        Dim projects As EnvDTE.Projects
+        Dim proj As EnvDTE.Project
         Dim properties As EnvDTE.Properties
-        Dim property__3 As EnvDTE.[Property]
+        Dim kindProperty As EnvDTE.[Property]
 
         vsSolution = dte2.Solution
-        projects__1 = vsSolution.Projects
+        projects = vsSolution.Projects
 
-        For Each project__2 In projects__1
+        For Each proj In projects
 
-            Dim tmp As String = project__2.FullName
+            Dim tmp As String = proj.FullName
             Datei = tmp
 
             ' EndsWith is case-sensitive, so the casing of the build event's project name must
             ' match the project path.
             If (tmp.EndsWith(Project)) Then
-                properties = project__2.Properties
+                properties = proj.Properties
                 If (Not (properties Is Nothing)) Then
-                    property__3 = properties.Item("Kind")
-                    If (Not (property__3 Is Nothing)) Then
+                    kindProperty = properties.Item("Kind")
+                    If (Not (kindProperty Is Nothing)) Then
 
-                        If (property__3.Value.ToString = "VCProject") Then
+                        If (kindProperty.Value.ToString = "VCProject") Then
 
                             Dim R As New cProjectReader
 
                             R.Read(tmp)
-                            projectObj = project__2
+                            projectObj = proj
 
                             Return R.isAdwinProject
 
@@ -227,14 +227,14 @@ Module MGlobal
     End Function
     Public Function isAdwinProject(ByVal Project As EnvDTE.Project) As Boolean
         Dim properties As EnvDTE.Properties
-        Dim property__ As EnvDTE.[Property]
+        Dim kindProperty As EnvDTE.[Property]
 
         properties = Project.Properties
         If (Not (properties Is Nothing)) Then
-            property__ = properties.Item("Kind")
-            If (Not (property__ Is Nothing)) Then
+            kindProperty = properties.Item("Kind")
+            If (Not (kindProperty Is Nothing)) Then
 
-                If (property__.Value.ToString = "VCProject") Then
+                If (kindProperty.Value.ToString = "VCProject") Then
 
                     Dim R As New cProjectReader
 
@@ -301,8 +301,8 @@ Module MGlobal
     ''' </summary>
     Private Sub _dispBuildEvents_OnBuildDoneEventHandler(Scope As vsBuildScope, Action As vsBuildAction) Handles bldevents.OnBuildDone
 
-        For Each project__2 As EnvDTE.Project In dte2.Solution.Projects
-            Delete_TmpFiles(project__2)
+        For Each proj As EnvDTE.Project In dte2.Solution.Projects
+            Delete_TmpFiles(proj)
         Next
 
 
@@ -317,14 +317,14 @@ Module MGlobal
         Try
             Dim Datei As String = Project.FullName
             Dim properties As EnvDTE.Properties
-            Dim property__ As EnvDTE.[Property]
+            Dim kindProperty As EnvDTE.[Property]
 
             properties = Project.Properties
             If (Not (properties Is Nothing)) Then
-                property__ = properties.Item("Kind")
-                If (Not (property__ Is Nothing)) Then
+                kindProperty = properties.Item("Kind")
+                If (Not (kindProperty Is Nothing)) Then
 
-                    If (property__.Value.ToString = "VCProject") Then
+                    If (kindProperty.Value.ToString = "VCProject") Then
 
                         Dim R As New cProjectReader
 
@@ -386,8 +386,8 @@ Module MGlobal
         Next
     End Sub
     Public Sub Change_All_VCXPROJs()
-        For Each project__2 As EnvDTE.Project In dte2.Solution.Projects
-            Change_VCXPROJ(project__2)
+        For Each proj As EnvDTE.Project In dte2.Solution.Projects
+            Change_VCXPROJ(proj)
         Next
     End Sub
     Public Sub _dispSolutionEvents_ProjectAddedEventHandler(ByVal Project As EnvDTE.Project) Handles solEvents.ProjectAdded
@@ -405,15 +405,15 @@ Module MGlobal
 
 
             Dim properties As EnvDTE.Properties
-            Dim property__ As EnvDTE.[Property]
+            Dim kindProperty As EnvDTE.[Property]
 
             properties = Project.Properties
             If (Not (properties Is Nothing)) Then
-                property__ = properties.Item("Kind")
+                kindProperty = properties.Item("Kind")
 
-                If (Not (property__ Is Nothing)) Then
+                If (Not (kindProperty Is Nothing)) Then
 
-                    If (property__.Value.ToString = "VCProject") Then
+                    If (kindProperty.Value.ToString = "VCProject") Then
 
                         Dim R As New cProjectReader
 
@@ -441,10 +441,10 @@ Module MGlobal
         Dim version As String = ""
         Try
 
-            Dim assembly__1 As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
+            Dim executingAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
 
             ' Create the VSIX pkg path
-            Dim vsixPkgPath As String = assembly__1.Location
+            Dim vsixPkgPath As String = executingAssembly.Location
 
             ' Create a working directory
             Dim dir As String = System.IO.Path.GetDirectoryName(vsixPkgPath)
