@@ -206,10 +206,10 @@ Module Main
     Private Function Debug() As String()
         ' Chooses which canned argument set Debug returns. It is used only when
         ' DEBUGMODE_DEVELOPER is on, and each set mirrors an NMake command line.
-        Dim mode As Integer = 2
+        Dim mode As cProjectDatas.eMode = cProjectDatas.eMode.Access2ADwin
         Dim args() As String = Nothing
         Select Case mode
-            Case 1
+            Case cProjectDatas.eMode.GenerateMakefile
                 'ADwinC - Project1 Delete
                 ReDim args(4)
                 args(0) = "-PrjName=C:\Users\devuser\source\repos\ADwinC Project1Delete\ADwinC Project6 mit PRINTTTTTTT\ADwinC Project6 mit PRINTTTTTTT.vcxproj"
@@ -217,14 +217,14 @@ Module Main
                 args(2) = "-Sys=Pro2"
                 args(3) = "-ProcType=T12"
                 args(4) = "-VS_INCS=C:\Users\devuser\source\repos\ADwinC Project1Delete\ADwinC Project6 mit PRINTTTTTTT\;C:\Users\devuser\source\repos\ADwinC Project1Delete\ADwinC Project6 mit PRINTTTTTTT\inc;C:\ADwin\ADwinC\Lib\Common\ARM\LIB\Include;C:\ADwin\ADwinC\Lib\Common\ARM\INCLUDE;C:\ADwin\ADwinC\Lib\Common\Includes;C:\ADwin\ADwinC\Lib\Pro2_T12;C:\ADwin\ADwinC\Lib\X_T121;C:\ADwin\ADwinC\Lib\Gold3_T12"
-            Case 2
+            Case cProjectDatas.eMode.Access2ADwin
                 'ACCESS
                 ReDim args(3)
                 args(0) = "-PrjName=C:\Users\devuser\source\repos\ADwinC Project1Delete\ADwinC Project6 mit PRINTTTTTTT\ADwinC Project6 mit PRINTTTTTTT.vcxproj"
                 args(1) = "-Mode=Acc"
                 args(2) = "-Sys=Pro2"
                 args(3) = "-ProcType=T12"
-            Case 3
+            Case cProjectDatas.eMode.Debug
                 'DEBUG MODE from Visual Studio IDE Project
                 ReDim args(0)
                 args(0) = "-Mode=Dbg"
