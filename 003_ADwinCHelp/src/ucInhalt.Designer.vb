@@ -28,7 +28,7 @@ Partial Class ucInhalt
         Me.ToolStrip1 = New System.Windows.Forms.ToolStrip()
         Me.ToolStripButton2 = New System.Windows.Forms.ToolStripButton()
         Me.ToolStripButton3 = New System.Windows.Forms.ToolStripButton()
-        Me.TV = New ADwinCHelp.BuffertTreeView()
+        Me.TV = New ADwinCHelp.BufferedTreeView()
         Me.ToolStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -98,7 +98,7 @@ Partial Class ucInhalt
 
     End Sub
     Friend WithEvents IL As System.Windows.Forms.ImageList
-    Friend WithEvents TV As BuffertTreeView
+    Friend WithEvents TV As BufferedTreeView
     Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
     Friend WithEvents ToolStripButton2 As System.Windows.Forms.ToolStripButton
     Friend WithEvents ToolStripButton3 As System.Windows.Forms.ToolStripButton

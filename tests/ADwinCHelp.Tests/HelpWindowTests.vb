@@ -158,8 +158,8 @@ Public Class HelpWindowTests
 
     <Fact>
     Public Sub Text_box_leaves_keys_but_Escape_to_normal_handling()
-        Dim Taste As MethodInfo = GetType(ToolSTripTextBoxEx).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim Behandelt As Func(Of Keys, Boolean) = Function(K) H.UI(Function() CBool(Taste.Invoke(New ToolSTripTextBoxEx, {New Message, K})))
+        Dim Taste As MethodInfo = GetType(ToolStripTextBoxEx).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim Behandelt As Func(Of Keys, Boolean) = Function(K) H.UI(Function() CBool(Taste.Invoke(New ToolStripTextBoxEx, {New Message, K})))
         Assert.False(Behandelt(Keys.Enter))
         Assert.False(Behandelt(Keys.Control Or Keys.C))
         Assert.True(Behandelt(Keys.Escape))

@@ -4,7 +4,7 @@
 ''' ToolStripTextBox that records whether Escape was the last command key and takes focus away on
 ''' Escape.
 ''' </summary>
-Public Class ToolSTripTextBoxEx
+Public Class ToolStripTextBoxEx
     Inherits ToolStripTextBox
 
 #Region "CONST"

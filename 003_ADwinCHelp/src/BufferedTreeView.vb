@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 ''' TreeView that switches on the native double-buffer extended style to reduce flicker when it
 ''' redraws.
 ''' </summary>
-Public Class BuffertTreeView
+Public Class BufferedTreeView
     Inherits System.Windows.Forms.TreeView
     ' TreeViewControl mit aktivierter 
     ' Doppelpufferung
