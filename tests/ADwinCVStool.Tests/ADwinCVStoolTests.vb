@@ -2,7 +2,7 @@ Public Class ADwinCVStoolTests
 
     Private Const Title As String = "ADwinCVStool"
 
-    ' Job 1: Gen writes build\Makefile.mak and build\ADwinModes.txt, per system, processor and mode.
+    ' Gen writes build\Makefile.mak and build\ADwinModes.txt, per system, processor and mode.
     <Theory>
     <InlineData("ADwin-Pro II", "T12", False, "ADwin_Pro2_T12.o", "-D__PRO2_T12__")>
     <InlineData("ADwin-X", "T12.1", False, "ADwin_X_T121.o", "-D__X_T121__")>
@@ -34,7 +34,7 @@ Public Class ADwinCVStoolTests
         End Using
     End Sub
 
-    ' Job 2: Acc stops the running process, loads the built image and starts it when AUTOSTART is set.
+    ' Acc stops the running process, loads the built image and starts it when AUTOSTART is set.
     <Theory>
     <InlineData(True, "loaded and started.")>
     <InlineData(False, "loaded.")>
@@ -73,7 +73,7 @@ Public Class ADwinCVStoolTests
         End Using
     End Sub
 
-    ' Job 3: Dbg shows its message box (run in this process, so the test can close the box).
+    ' Dbg shows its message box (run in this process, so the test can close the box).
     <Fact>
     Public Sub Dbg_ShowsMessageBox()
         Dim main = Type.GetType("ADwinC_VStool.Main, ADwinCVStool", True).GetMethod("Main")
@@ -114,7 +114,7 @@ Public Class ADwinCVStoolTests
         End Using
     End Sub
 
-    ' Job 4: each checked error prints "<title>: error CODE: text" and exits with 2.
+    ' Each checked error prints "<title>: error CODE: text" and exits with 2.
     <Fact>
     Public Sub ArgumentErrors()
         Using r As New Run
