@@ -95,9 +95,9 @@ Public NotInheritable Class CompileCommand
                 If dte2.ActiveDocument Is Nothing Then Return 'Active document does not always return the document currently open, if focus is in toolwindow ADwinC.
                 If dte2.ActiveDocument.ProjectItem Is Nothing Then Return 'Active document does not always return the document currently open, if focus is in toolwindow ADwinC.
                 Dim ContainingProject As EnvDTE.Project = dte2.ActiveDocument.ProjectItem.ContainingProject
-                Dim OpenedFileFullNmame As String = dte2.ActiveDocument.FullName
+                Dim OpenedFileFullName As String = dte2.ActiveDocument.FullName
                 If ContainingProject Is Nothing Then Return
-                Dim ProjekFullName As String = ContainingProject.FileName
+                Dim ProjektFullName As String = ContainingProject.FileName
                 'Nur kompilieren, wenn die C-Datei im Editor das ausgewählte Projekt ist.
                 For Each item As EnvDTE.SelectedItem In selectedItem.Collection
                     Dim Datei As String = ""
@@ -107,10 +107,10 @@ Public NotInheritable Class CompileCommand
                         Dim projectItemName As String = item.ProjectItem.FileNames(1)
                         ' Every selected file item must be the open document, otherwise the
                         ' build is cancelled; items without a ProjectItem are skipped.
-                        If OpenedFileFullNmame = projectItemName Then
+                        If OpenedFileFullName = projectItemName Then
                             ' The check uses the project file of the open document, not of the
                             ' selected item.
-                            If Not (isAdwinProject(ProjekFullName, Datei, Nothing)) Then Return
+                            If Not (isAdwinProject(ProjektFullName, Datei, Nothing)) Then Return
                         Else
                             Return
                         End If

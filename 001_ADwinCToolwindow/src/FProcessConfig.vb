@@ -159,10 +159,10 @@ Public Class FProcessConfig
 
         ' The combo index is used as the optimisation level. The order O0..Ofast in Init_Layout
         ' must match the level values 0..5.
-        CBOptimizeLevel.SelectedIndex = procConfig.OptimaztionLevel
+        CBOptimizeLevel.SelectedIndex = procConfig.OptimizationLevel
 
         TBStacksize.Text = procConfig.Stacksize.ToString
-        TBInitialDelay.Text = procConfig.IntitialProcessdelay.ToString
+        TBInitialDelay.Text = procConfig.InitialProcessdelay.ToString
         TBVersion.Text = procConfig.UserVersion
     End Sub
 
@@ -344,10 +344,10 @@ Public Class FProcessConfig
         If actualItem Is Nothing Then Return
 
         ' Index 0..5 maps directly onto the level values (O0 = 0, Ofast = 5).
-        Dim _val As cProcessConfig.eOptimzationLevel = CBOptimizeLevel.SelectedIndex
-        If actualItem.OptimaztionLevel = _val Then Return
+        Dim _val As cProcessConfig.eOptimizationLevel = CBOptimizeLevel.SelectedIndex
+        If actualItem.OptimizationLevel = _val Then Return
 
-        actualItem.OptimaztionLevel = _val
+        actualItem.OptimizationLevel = _val
     End Sub
 
     Private Sub TBInitialDelay_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles TBInitialDelay.Validating
@@ -356,10 +356,10 @@ Public Class FProcessConfig
 
             ' Text that does not parse as an integer throws too, and is handled like an
             ' out-of-range value. The check runs even when no project is selected.
-            If Not cProcessConfig.Check_IntitialProcessdelay(_val) Then Throw New Exception("The value of ""Initial Processdelay"" must be greater than 0!")
+            If Not cProcessConfig.Check_InitialProcessdelay(_val) Then Throw New Exception("The value of ""Initial Processdelay"" must be greater than 0!")
             If actualItem Is Nothing Then Return
 
-            actualItem.IntitialProcessdelay = _val
+            actualItem.InitialProcessdelay = _val
         Catch ex As Exception
             Fehlermeldung(ex.Message)
             TBInitialDelay.Focus()

@@ -130,13 +130,13 @@ Public NotInheritable Class HelpCommand
     Private Sub Prepare_Text_4_Help(ByVal message As String)
         Dim vorsilbe As String = ""
         Dim Vorhanden As Boolean = False
-        Dim Ergebnis As Object = HelpHastable(message)
+        Dim Ergebnis As Object = HelpHashtable(message)
         If Ergebnis IsNot Nothing Then
             Vorhanden = Ergebnis
         End If
-        ' Converting Nothing to Boolean gives False, so words missing from HelpHastable get no
+        ' Converting Nothing to Boolean gives False, so words missing from HelpHashtable get no
         ' prefix. On ProII, for example, "Sleep" becomes "P_Sleep". Other systems get no prefix.
-        If CType(HelpHastable(message), Boolean) Then
+        If CType(HelpHashtable(message), Boolean) Then
             Select Case MGlobal.Einstellungen.System
                 Case cEinstellungen.eSystem.ProII
                     vorsilbe = "P_"

@@ -48,7 +48,7 @@ Module MGlobal
     Public fLicense As New FLizens
     Public dte2 As DTE2
 
-    Public HelpHastable As New Hashtable()
+    Public HelpHashtable As New Hashtable()
 
     Public VsixVersion As String = ""
 
@@ -376,13 +376,13 @@ Module MGlobal
     ''' </summary>
     Public Sub Refresh_Hashtable()
 
-        HelpHastable.Clear()
-        Dim F As FunctionInfo = FunctionInfo.loadInfos(System.IO.Path.Combine(pathADwinCLib, Einstellungen.Get_Libary_Path))
+        HelpHashtable.Clear()
+        Dim F As FunctionInfo = FunctionInfo.loadInfos(System.IO.Path.Combine(pathADwinCLib, Einstellungen.Get_Library_Path))
         For Each h As String In F.LibFunctions
-            HelpHastable.Add(h, True)
+            HelpHashtable.Add(h, True)
         Next
         For Each h As String In F.SystemFunctions
-            HelpHastable.Add(h, False)
+            HelpHashtable.Add(h, False)
         Next
     End Sub
     Public Sub Change_All_VCXPROJs()

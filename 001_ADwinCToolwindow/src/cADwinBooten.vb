@@ -10,11 +10,11 @@ Public Class cADwinBooten
     Event BootErgebnis(ByVal Fehler As Boolean, ByVal ex As System.Exception)
     Private DeviceNo As Integer
     Private ProzessorTyp As ProcessorType
-    Private NetworktTimeout As Boolean
+    Private NetworkTimeout As Boolean
 
     Private Sub Worker_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles Worker.DoWork
         ' Reset on every run because the same instance can boot more than once.
-        NetworktTimeout = False
+        NetworkTimeout = False
         Try
             Dim Adw As New ADwinSystem
             Adw.DeviceNumber = DeviceNo
@@ -22,13 +22,13 @@ Public Class cADwinBooten
         Catch ex As ADwinSystemException
             ' A driver exception is caught here, so e.Error stays Nothing and only this flag
             ' reports the failure to RunWorkerCompleted. Any other exception reaches it as e.Error.
-            NetworktTimeout = True
+            NetworkTimeout = True
             ADwinFehlermeldung(ex, "") 'Im RunWorkerCompleted gibt es keine Fehlermeldung beim Netzwerk-Timeout. daher ADwinFehlermeldung aufrufen, auch wenn beim Abschluss RunWorkerError anstlatt RunWorkerCompleted aufgerufen wird.
         End Try
     End Sub
 
     Private Sub Worker_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Worker.RunWorkerCompleted
-        If NetworktTimeout Then
+        If NetworkTimeout Then
             ' The message was already shown in DoWork, so no exception is passed on.
             RaiseEvent BootErgebnis(True, Nothing)
         ElseIf e.Error IsNot Nothing Then

@@ -302,7 +302,7 @@ Public Class cEinstellungen
     ''' Returns a relative path. Example: ProII with T12 gives "Pro2_T12\ADwin_Pro2_T12.xml". The
     ''' folder spells the system as "Pro2" and "Gold3", not in the upper case of the prebuilt texts.
     ''' </summary>
-    Function Get_Libary_Path() As String
+    Function Get_Library_Path() As String
         Dim Tmp As String = ""
 
         Dim s0 As String = "ADwin_"

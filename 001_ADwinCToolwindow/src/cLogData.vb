@@ -265,7 +265,7 @@ Public Class cLogData
         Loop
     End Sub
 
-    Private Shared Sub LoopFormatedValues(start As Integer, [stop] As Integer, values As Byte(), ByRef logs As Dictionary(Of Integer, List(Of String)))
+    Private Shared Sub LoopFormattedValues(start As Integer, [stop] As Integer, values As Byte(), ByRef logs As Dictionary(Of Integer, List(Of String)))
         Dim proc As Byte = values(start)
         Dim key As Byte = values(start + 1)
         Dim timer As Int64 = BitConverter.ToInt64(values, start + 2)

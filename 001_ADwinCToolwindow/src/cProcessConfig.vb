@@ -42,7 +42,7 @@ Public Class cProcessConfig
         INITIAL_PROCESSDELAY
         STACKSIZE
         MEMORY_LOCATION
-        OPTIMAZATION_LEVEL
+        OPTIMIZATION_LEVEL
         USER_VERSION
     End Enum
 
@@ -62,7 +62,7 @@ Public Class cProcessConfig
         dictSettings.Add(eSetting.INITIAL_PROCESSDELAY, New cDefine)
         dictSettings.Add(eSetting.STACKSIZE, New cDefine)
         dictSettings.Add(eSetting.MEMORY_LOCATION, New cDefine)
-        dictSettings.Add(eSetting.OPTIMAZATION_LEVEL, New cDefine)
+        dictSettings.Add(eSetting.OPTIMIZATION_LEVEL, New cDefine)
         dictSettings.Add(eSetting.USER_VERSION, New cDefine)
     End Sub
     Private Sub Set_Dictionary_Defaults()
@@ -163,18 +163,18 @@ Public Class cProcessConfig
         End Set
     End Property
 
-    Public Shared Function Check_IntitialProcessdelay(initProcessdelay As Integer) As Boolean
+    Public Shared Function Check_InitialProcessdelay(initProcessdelay As Integer) As Boolean
         ' Zero and negative values are rejected, and there is no upper bound. The same rule
         ' applies to the stack size.
         Return (initProcessdelay > 0)
     End Function
-    Private _IntitialProcessdelay As Integer
-    Public Property IntitialProcessdelay As Integer
+    Private _InitialProcessdelay As Integer
+    Public Property InitialProcessdelay As Integer
         Get
-            Return _IntitialProcessdelay
+            Return _InitialProcessdelay
         End Get
         Set(value As Integer)
-            _IntitialProcessdelay = value
+            _InitialProcessdelay = value
             PropertyChanged()
         End Set
     End Property
@@ -219,7 +219,7 @@ Public Class cProcessConfig
         End Set
     End Property
 
-    Public Enum eOptimzationLevel
+    Public Enum eOptimizationLevel
         NONE = -1
         O0
         O1
@@ -228,31 +228,31 @@ Public Class cProcessConfig
         Os
         Ofast
     End Enum
-    Public Shared Function Check_OptimzationLevel(optLevel As Integer) As eOptimzationLevel
+    Public Shared Function Check_OptimizationLevel(optLevel As Integer) As eOptimizationLevel
         Select Case optLevel
             Case 0
-                Return eOptimzationLevel.O0
+                Return eOptimizationLevel.O0
             Case 1
-                Return eOptimzationLevel.O1
+                Return eOptimizationLevel.O1
             Case 2
-                Return eOptimzationLevel.O2
+                Return eOptimizationLevel.O2
             Case 3
-                Return eOptimzationLevel.O3
+                Return eOptimizationLevel.O3
             Case 4
-                Return eOptimzationLevel.Os
+                Return eOptimizationLevel.Os
             Case 5
-                Return eOptimzationLevel.Ofast
+                Return eOptimizationLevel.Ofast
             Case Else
-                Return eOptimzationLevel.NONE
+                Return eOptimizationLevel.NONE
         End Select
     End Function
-    Private _OptimaztionLevel As eOptimzationLevel
-    Public Property OptimaztionLevel As eOptimzationLevel
+    Private _OptimizationLevel As eOptimizationLevel
+    Public Property OptimizationLevel As eOptimizationLevel
         Get
-            Return _OptimaztionLevel
+            Return _OptimizationLevel
         End Get
-        Set(value As eOptimzationLevel)
-            _OptimaztionLevel = value
+        Set(value As eOptimizationLevel)
+            _OptimizationLevel = value
             PropertyChanged()
         End Set
     End Property
@@ -318,7 +318,7 @@ Public Class cProcessConfig
             Dim definememberLength As Integer = 0
             Dim definemember As String = ""
 
-            Dim nGropups As Integer
+            Dim nGroups As Integer
 
             For i = 0 To processConfigLines.Length - 1
 
@@ -333,20 +333,20 @@ Public Class cProcessConfig
                     ' not taken in. Example: "#define CFG_PROCESS_NO 3 // x" gives group 1
                     ' "#define CFG_PROCESS_NO " and group 3 "3".
                     matches = Regex.Matches(thisline, "(^\s*#define\s+(\S+)\s+)([^\s\/]+)") 'check for a value at second word
-                    nGropups = 4
+                    nGroups = 4
                     If matches.Count = 0 Then 'no value found
                         ' Lines with no value, such as "#define CFG_PRIORITY_HIGH", fall back
                         ' to this pattern. Here group 1 is only "#define" and its spaces, not
                         ' the name. That is why writing back adds the whole name for event
                         ' source and priority, but only the value for the other settings.
                         matches = Regex.Matches(thisline, "(^\s*#define\s+)(\w+)")
-                        nGropups = 3
+                        nGroups = 3
                     End If
 
                     For Each mm As Match In matches
                         ' A match of the other pattern's shape is skipped, so every group
                         ' index used below refers to the pattern that matched.
-                        If mm.Groups.Count <> nGropups Then
+                        If mm.Groups.Count <> nGroups Then
                             Continue For
                         End If
 
@@ -369,10 +369,10 @@ Public Class cProcessConfig
                                 _ProcessNo = processNo
 
                             Case "CFG_EVENTSOURCE_TIMER", "CFG_EVENTSOURCE_EXTERN"
-                                Dim evenetsource As eEventSource = Check_Eventsource(mm.Groups(2).Value)
-                                If evenetsource = eEventSource.NONE Then Throw New Exception("Use ""CFG_EVENTSOURCE_TIMER"" or ""CFG_EVENTSOURCE_EXTERN""!")
+                                Dim eventsource As eEventSource = Check_Eventsource(mm.Groups(2).Value)
+                                If eventsource = eEventSource.NONE Then Throw New Exception("Use ""CFG_EVENTSOURCE_TIMER"" or ""CFG_EVENTSOURCE_EXTERN""!")
                                 thissetting = eSetting.EVENT_SOURCE
-                                _EventSource = evenetsource
+                                _EventSource = eventsource
 
                             Case "CFG_PRIORITY_HIGH", "CFG_PRIORITY_LOW"
                                 Dim priority As ePriority = Check_Priority(mm.Groups(2).Value)
@@ -387,9 +387,9 @@ Public Class cProcessConfig
 
                             Case "CFG_INITIAL_PROCESSDELAY"
                                 If Integer.TryParse(mm.Groups(3).Value, processNo) = False Then Throw New Exception("The value of ""CFG_INITIAL_PROCESSDELAY"" must be an integer!")
-                                If Check_IntitialProcessdelay(processNo) = False Then Throw New Exception("The value of ""CFG_INITIAL_PROCESSDELAY"" must be greater than 0!")
+                                If Check_InitialProcessdelay(processNo) = False Then Throw New Exception("The value of ""CFG_INITIAL_PROCESSDELAY"" must be greater than 0!")
                                 thissetting = eSetting.INITIAL_PROCESSDELAY
-                                _IntitialProcessdelay = processNo
+                                _InitialProcessdelay = processNo
 
                             Case "CFG_STACKSIZE"
                                 If Integer.TryParse(mm.Groups(3).Value, processNo) = False Then Throw New Exception("The value of ""CFG_STACKSIZE"" must be an integer!")
@@ -406,10 +406,10 @@ Public Class cProcessConfig
 
                             Case "CFG_COMPILER_OPTIMIZATION_LEVEL"
                                 If Integer.TryParse(mm.Groups(3).Value, processNo) = False Then Throw New Exception("The value of ""CFG_COMPILER_OPTIMIZATION_LEVEL"" must be an integer!")
-                                Dim opt As eOptimzationLevel = Check_OptimzationLevel(processNo)
-                                If opt = eOptimzationLevel.NONE Then Throw New Exception("The value of ""CFG_COMPILER_OPTIMIZATION_LEVEL"" must be between 0 and 5!")
-                                thissetting = eSetting.OPTIMAZATION_LEVEL
-                                _OptimaztionLevel = opt
+                                Dim opt As eOptimizationLevel = Check_OptimizationLevel(processNo)
+                                If opt = eOptimizationLevel.NONE Then Throw New Exception("The value of ""CFG_COMPILER_OPTIMIZATION_LEVEL"" must be between 0 and 5!")
+                                thissetting = eSetting.OPTIMIZATION_LEVEL
+                                _OptimizationLevel = opt
 
                             Case "CFG_USER_VERSION"
                                 thissetting = eSetting.USER_VERSION
@@ -448,7 +448,7 @@ Public Class cProcessConfig
                             Throw New Exception("The define ""CFG_STACKSIZE"" cannot be found!")
                         Case eSetting.MEMORY_LOCATION
                             Throw New Exception("The define ""CFG_MEMORY_CACHEABLE"" cannot be found!")
-                        Case eSetting.OPTIMAZATION_LEVEL
+                        Case eSetting.OPTIMIZATION_LEVEL
                             Throw New Exception("The define ""CFG_COMPILER_OPTIMIZATION_LEVEL"" cannot be found!")
                         Case eSetting.USER_VERSION
                             Throw New Exception("The define ""CFG_USER_VERSION"" cannot be found!")
@@ -506,7 +506,7 @@ Public Class cProcessConfig
                     Case eSetting.LOW_PROCESS_PRIORITY
                         definemember = definemember + LowProcessPriority.ToString
                     Case eSetting.INITIAL_PROCESSDELAY
-                        definemember = definemember + IntitialProcessdelay.ToString
+                        definemember = definemember + InitialProcessdelay.ToString
                     Case eSetting.STACKSIZE
                         definemember = definemember + Stacksize.ToString
                     Case eSetting.MEMORY_LOCATION
@@ -514,10 +514,10 @@ Public Class cProcessConfig
                         ' (UNCACHEABLE = 0, CACHEABLE = 1). Reordering the enum changes what
                         ' is written.
                         definemember = definemember + CInt(MemoryLocation).ToString
-                    Case eSetting.OPTIMAZATION_LEVEL
+                    Case eSetting.OPTIMIZATION_LEVEL
                         ' Writes 0 to 5 in declaration order from O0 to Ofast, the inverse of
-                        ' Check_OptimzationLevel. The enum order must stay in step with it.
-                        definemember = definemember + CInt(OptimaztionLevel).ToString
+                        ' Check_OptimizationLevel. The enum order must stay in step with it.
+                        definemember = definemember + CInt(OptimizationLevel).ToString
                     Case eSetting.USER_VERSION
                         definemember = definemember + UserVersion
                 End Select

@@ -49,14 +49,14 @@ Public Class BuildTests
         MGlobal.Einstellungen.Processor = cEinstellungen.eProcessor.T121
         Try
             MGlobal.Refresh_Hashtable()
-            Assert.Equal(2, MGlobal.HelpHastable.Count)
-            Assert.False(MGlobal.HelpHastable("Sleep"))
-            Assert.True(MGlobal.HelpHastable("ADC_Read"))
+            Assert.Equal(2, MGlobal.HelpHashtable.Count)
+            Assert.False(MGlobal.HelpHashtable("Sleep"))
+            Assert.True(MGlobal.HelpHashtable("ADC_Read"))
 
             MGlobal.Einstellungen.System = cEinstellungen.eSystem.ProII
             MGlobal.Einstellungen.Processor = cEinstellungen.eProcessor.T12
             MGlobal.Refresh_Hashtable()
-            Assert.Equal(0, MGlobal.HelpHastable.Count)
+            Assert.Equal(0, MGlobal.HelpHashtable.Count)
         Finally
             MGlobal.pathADwinCLib = ""
             Directory.Delete(Ordner, True)

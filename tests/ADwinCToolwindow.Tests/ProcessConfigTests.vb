@@ -34,17 +34,17 @@ Public Class ProcessConfigTests
         Assert.Equal(cProcessConfig.eEventSource.TIMER, C.EventSource)
         Assert.Equal(cProcessConfig.ePriority.HIGH, C.Priority)
         Assert.Equal(-2, C.LowProcessPriority)
-        Assert.Equal(3000, C.IntitialProcessdelay)
+        Assert.Equal(3000, C.InitialProcessdelay)
         Assert.Equal(100, C.Stacksize)
         Assert.Equal(cProcessConfig.eMemoryLocation.CACHEABLE, C.MemoryLocation)
-        Assert.Equal(cProcessConfig.eOptimzationLevel.O2, C.OptimaztionLevel)
+        Assert.Equal(cProcessConfig.eOptimizationLevel.O2, C.OptimizationLevel)
         Assert.Equal("1.0", C.UserVersion)
         Assert.Equal("Proc", C.ToString())
 
         C.ProcessNo = 10
         C.EventSource = cProcessConfig.eEventSource.EXTERN
         C.Priority = cProcessConfig.ePriority.LOW
-        C.OptimaztionLevel = cProcessConfig.eOptimzationLevel.Ofast
+        C.OptimizationLevel = cProcessConfig.eOptimizationLevel.Ofast
         Assert.Equal(1, Geaendert)
         Assert.Equal("Proc*", C.ToString())
         C.Change_ProcessConfig()

@@ -23,7 +23,7 @@ Public Class SettingsFileTests
             Assert.Contains(z, Zeilen)
         Next
         Assert.Equal(Define, E.Intellisense_Prebuild_System_Processor_Text())
-        Assert.Equal(Path.Combine(Ordner, "ADwin_" & Ordner & ".xml"), E.Get_Libary_Path())
+        Assert.Equal(Path.Combine(Ordner, "ADwin_" & Ordner & ".xml"), E.Get_Library_Path())
         Assert.Equal("1A Hex  " & ProcessorText & "  " & SystemText, E.Info_als_text())
         E.DoNotAccessTheDevice = True
         Assert.Equal(ProcessorText & "  " & SystemText, E.Info_als_text())
