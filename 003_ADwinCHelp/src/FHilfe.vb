@@ -124,7 +124,7 @@ Public Class FHilfe
                 ' its fallback. Exceptions also end in False.
                 If URL.Trim = "" Then Return False
                 UcBrowser1.Navigate(Webaufruf_zusammenbauen(URL), False)
-                Syncronize(New Uri(UcBrowser1.Letzte_URL))
+                Synchronize(New Uri(UcBrowser1.Letzte_URL))
                 doShow(Owner)
                 If Me.WindowState = Windows.Forms.FormWindowState.Minimized Then
                     Me.WindowState = FormWindowState.Normal
@@ -159,7 +159,7 @@ Public Class FHilfe
                 Dim URL As String = HilfeInfo.Suche_Einsprung(Name)
                 If URL.Trim = "" Then Return False
                 UcBrowser1.Navigate(Webaufruf_zusammenbauen(URL), False)
-                Syncronize(New Uri(UcBrowser1.Letzte_URL))
+                Synchronize(New Uri(UcBrowser1.Letzte_URL))
                 If Me.Visible = False Then doShow(Owner)
                 If Me.WindowState = Windows.Forms.FormWindowState.Minimized Then
                     Me.WindowState = FormWindowState.Normal
@@ -172,10 +172,10 @@ Public Class FHilfe
         Return False
     End Function
 
-    Public Delegate Sub Hilfe_Aufrufen_NameDelegate(ByVal ADwinCompiler As eADwinCompiler, ByVal ADwinSystem As eADwinSystem, ByVal Datei As String, ByVal Name As String, ByVal Name_nicht_gefunden As String, ByVal ID_nicht_gefunen As Integer)
-    Public Sub Hilfe_Aufrufen_Name(ByVal ADwinCompiler As eADwinCompiler, ByVal ADwinSystem As eADwinSystem, ByVal Datei As String, ByVal Name As String, ByVal Name_nicht_gefunden As String, ByVal ID_nicht_gefunen As Integer)
+    Public Delegate Sub Hilfe_Aufrufen_NameDelegate(ByVal ADwinCompiler As eADwinCompiler, ByVal ADwinSystem As eADwinSystem, ByVal Datei As String, ByVal Name As String, ByVal Name_nicht_gefunden As String, ByVal ID_nicht_gefunden As Integer)
+    Public Sub Hilfe_Aufrufen_Name(ByVal ADwinCompiler As eADwinCompiler, ByVal ADwinSystem As eADwinSystem, ByVal Datei As String, ByVal Name As String, ByVal Name_nicht_gefunden As String, ByVal ID_nicht_gefunden As Integer)
         If Me.InvokeRequired Then
-            Me.Invoke(New Hilfe_Aufrufen_NameDelegate(AddressOf Hilfe_Aufrufen_Name), ADwinCompiler, ADwinSystem, Datei, Name, Name_nicht_gefunden, ID_nicht_gefunen)
+            Me.Invoke(New Hilfe_Aufrufen_NameDelegate(AddressOf Hilfe_Aufrufen_Name), ADwinCompiler, ADwinSystem, Datei, Name, Name_nicht_gefunden, ID_nicht_gefunden)
         Else
             IPC_ADwinCompiler = ADwinCompiler
             IPC_ADwinSystem = ADwinSystem
@@ -183,8 +183,8 @@ Public Class FHilfe
                 If Not Hilfe_Aufrufen(Datei, Name_nicht_gefunden) Then
                     ' The fallback ID is only tried when it is greater than 0. Hilfeseite_Aufrufen
                     ' tries its fallback ID without this check.
-                    If ID_nicht_gefunen > 0 Then
-                        Hilfe_Aufrufen(Datei, ID_nicht_gefunen)
+                    If ID_nicht_gefunden > 0 Then
+                        Hilfe_Aufrufen(Datei, ID_nicht_gefunden)
                     End If
                 End If
             End If
@@ -320,12 +320,12 @@ Public Class FHilfe
     ''' The Content tab is tried first, then the Commands tab. If neither knows the page, the
     ''' selected tab stays as it is.
     ''' </summary>
-    Public Sub Syncronize(ByVal URL As System.Uri) Handles UcBrowser1.Syncronize
+    Public Sub Synchronize(ByVal URL As System.Uri) Handles UcBrowser1.Synchronize
         Dim s As String = Seite_Extrahieren(URL)
-        If UcInhalt1.Synchgronisieren(s) Then
+        If UcInhalt1.Synchronisieren(s) Then
             TC.SelectedTab = TPInhalt
         Else
-            If UcBefehle1.Syncronisiere(s) Then
+            If UcBefehle1.Synchronisiere(s) Then
                 TC.SelectedTab = TPBefehle
             Else
             End If

@@ -416,7 +416,7 @@ Public Class classHilfeInfo
         ''' dropping case-insensitive neighbours and dropping words of one character or less, the
         ''' result is " der Hund ", with every word enclosed in spaces.
         ''' </summary>
-        Private Function Text_breinigen(ByVal s As String) As String
+        Private Function Text_bereinigen(ByVal s As String) As String
 
             If s = Nothing Then Return ""
             ' Character 173 is removed rather than turned into a space, so a word split by it
@@ -502,7 +502,7 @@ Public Class classHilfeInfo
                 End Try
 
 
-                Dim s As String = Text_breinigen(SuchText.text)
+                Dim s As String = Text_bereinigen(SuchText.text)
 
 
                 ' Pages without any indexable word are not added. Only the file name is stored,
@@ -698,18 +698,18 @@ Public Class classHilfeInfo
                     Try
 
                         If Zeile.StartsWith("#define ") Then
-                            Dim Indize As Integer = Zeile.IndexOf("0x")
+                            Dim Index As Integer = Zeile.IndexOf("0x")
                             ' A define without "0x" aborts the whole load, while a hex value that
                             ' fails to parse only drops that line.
-                            If Indize = -1 Then
+                            If Index = -1 Then
                                 MessageBox.Show("Fehler in Zeile " & i.ToString & "  >" & Zeile & "<" & vbCrLf & "Keine HexZahl", "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 Return False
                             End If
                             ' The name is the text between "#define " (8 characters) and "0x".
                             ' "#define add 0x1A" gives name "add" and value 26, and anything after
                             ' the first space behind the number is ignored.
-                            Dim Name As String = Zeile.Substring(8, Indize - 8).Trim
-                            Zeile = Zeile.Substring(Indize)
+                            Dim Name As String = Zeile.Substring(8, Index - 8).Trim
+                            Zeile = Zeile.Substring(Index)
                             Dim b As String() = Zeile.Split(" "c)
                             Zeile = b(0).Replace("0x", "")
 

@@ -10,7 +10,7 @@ Module mGlobal
 
     Public ADwinSystem_kurz As String = "SP1"
     ''' <summary>
-    ''' Must match a tab title for Syncronisiere to prefer that tab.
+    ''' Must match a tab title for Synchronisiere to prefer that tab.
     ''' </summary>
     Public ADwinSystem_lang As String = "Gold"
     Public IPC_ADwinSystem As eADwinSystem

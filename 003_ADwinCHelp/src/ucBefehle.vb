@@ -205,7 +205,7 @@ Public Class ucBefehle
     ''' Picks a tab whose loaded text contains Datei (case-sensitive), preferring the tab titled
     ''' like ADwinSystem_lang. False leaves the selection unchanged.
     ''' </summary>
-    Public Function Syncronisiere(ByVal Datei As String) As Boolean
+    Public Function Synchronisiere(ByVal Datei As String) As Boolean
 
         Dim HGDatei As String = mGlobal.ADwinSystem_lang
 

@@ -25,7 +25,7 @@ Partial Class ucBrowser
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ucBrowser))
         Me.ToolStrip = New System.Windows.Forms.ToolStrip
         Me.TSBPrint = New System.Windows.Forms.ToolStripButton
-        Me.TSBPrintPrevies = New System.Windows.Forms.ToolStripButton
+        Me.TSBPrintPreview = New System.Windows.Forms.ToolStripButton
         Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator
         Me.ToolStripButton1 = New System.Windows.Forms.ToolStripButton
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator
@@ -46,7 +46,7 @@ Partial Class ucBrowser
         'ToolStrip
         '
         Me.ToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.ToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.TSBPrint, Me.TSBPrintPrevies, Me.ToolStripSeparator2, Me.ToolStripButton1, Me.ToolStripSeparator1, Me.TSBZurueck, Me.TSBvor, Me.TSBHelpHistory, Me.TSLAufruf})
+        Me.ToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.TSBPrint, Me.TSBPrintPreview, Me.ToolStripSeparator2, Me.ToolStripButton1, Me.ToolStripSeparator1, Me.TSBZurueck, Me.TSBvor, Me.TSBHelpHistory, Me.TSLAufruf})
         Me.ToolStrip.Location = New System.Drawing.Point(0, 0)
         Me.ToolStrip.Name = "ToolStrip"
         Me.ToolStrip.Padding = New System.Windows.Forms.Padding(5, 0, 1, 0)
@@ -64,14 +64,14 @@ Partial Class ucBrowser
         Me.TSBPrint.Size = New System.Drawing.Size(23, 22)
         Me.TSBPrint.Text = "Print..."
         '
-        'TSBPrintPrevies
+        'TSBPrintPreview
         '
-        Me.TSBPrintPrevies.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.TSBPrintPrevies.Image = CType(resources.GetObject("TSBPrintPrevies.Image"), System.Drawing.Image)
-        Me.TSBPrintPrevies.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.TSBPrintPrevies.Name = "TSBPrintPrevies"
-        Me.TSBPrintPrevies.Size = New System.Drawing.Size(23, 22)
-        Me.TSBPrintPrevies.Text = "Printpreview..."
+        Me.TSBPrintPreview.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.TSBPrintPreview.Image = CType(resources.GetObject("TSBPrintPreview.Image"), System.Drawing.Image)
+        Me.TSBPrintPreview.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.TSBPrintPreview.Name = "TSBPrintPreview"
+        Me.TSBPrintPreview.Size = New System.Drawing.Size(23, 22)
+        Me.TSBPrintPreview.Text = "Printpreview..."
         '
         'ToolStripSeparator2
         '
@@ -190,7 +190,7 @@ Partial Class ucBrowser
     Friend WithEvents TSBvor As System.Windows.Forms.ToolStripButton
     Friend WithEvents TSBZurueck As System.Windows.Forms.ToolStripButton
     Friend WithEvents TSBPrint As System.Windows.Forms.ToolStripButton
-    Friend WithEvents TSBPrintPrevies As System.Windows.Forms.ToolStripButton
+    Friend WithEvents TSBPrintPreview As System.Windows.Forms.ToolStripButton
     Friend WithEvents TSBrowser As ADwinCHelp.ToolStripEx
     Friend WithEvents ILReiter As System.Windows.Forms.ImageList
     Friend WithEvents PBrowser As System.Windows.Forms.Panel

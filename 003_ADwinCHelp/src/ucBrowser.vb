@@ -381,7 +381,7 @@ Partial Public Class ucBrowser
         Me.aktueller_Webbrowser.ShowPrintDialog()
     End Sub
 
-    Private Sub TSBPrintPrevies_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBPrintPrevies.Click
+    Private Sub TSBPrintPreview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBPrintPreview.Click
         Me.aktueller_Webbrowser.ShowPrintPreviewDialog()
     End Sub
 
@@ -400,12 +400,12 @@ Partial Public Class ucBrowser
                 ' Stops when the checked tab has no page yet, so nothing is synchronized.
                 If ClassBrowserButton.Webbrowser.Url Is Nothing Then Exit Sub
                 If ClassBrowserButton.Webbrowser.Url.ToString.Trim <> "" Then
-                    RaiseEvent Syncronize(ClassBrowserButton.Webbrowser.Url)
+                    RaiseEvent Synchronize(ClassBrowserButton.Webbrowser.Url)
                 End If
             End If
         Next
     End Sub
-    Public Event Syncronize(ByVal URL As System.Uri)
+    Public Event Synchronize(ByVal URL As System.Uri)
 
 
     Private Sub WB_NewWindow(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)

@@ -57,7 +57,7 @@ Public Class ucInhalt
     ''' </summary>
     ''' <returns>true, falls die Seite im Inhalt gefunden wurde.</returns>
     ''' <remarks></remarks>
-    Public Function Synchgronisieren(ByVal URL As String) As Boolean
+    Public Function Synchronisieren(ByVal URL As String) As Boolean
         ' Matches the file name exactly, unlike Eintrag_anwaehlen, which matches by prefix.
         Return Waehle_Node(URL, TV.Nodes)
     End Function
