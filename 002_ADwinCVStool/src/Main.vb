@@ -1305,7 +1305,7 @@ Module Main
                 If CDbl(ProjectDatas.m_ProcessNo) = 10 Then
                     BinExt_ProcessNumber = "0"
                 ElseIf CDbl(ProjectDatas.m_ProcessNo) > 10 And CDbl(ProjectDatas.m_ProcessNo) <= 15 Then
-                    BinExt_ProcessNumber = Hex(ProjectDatas.m_ProcessNo - 1).ToString.ToUpper
+                    BinExt_ProcessNumber = Hex(ProjectDatas.m_ProcessNo - 1).ToUpper
                 Else
                     BinExt_ProcessNumber = ProjectDatas.m_ProcessNo
                 End If
@@ -1317,7 +1317,7 @@ Module Main
                 If CDbl(ProjectDatas.m_ProcessNo) = 10 Then
                     BinExt_ProcessNumber = "10"
                 ElseIf CDbl(ProjectDatas.m_ProcessNo) > 10 And CDbl(ProjectDatas.m_ProcessNo) <= 15 Then
-                    BinExt_ProcessNumber = "1" & Hex(ProjectDatas.m_ProcessNo - 1).ToString.ToUpper
+                    BinExt_ProcessNumber = "1" & Hex(ProjectDatas.m_ProcessNo - 1).ToUpper
                 Else
                     BinExt_ProcessNumber = "1" & ProjectDatas.m_ProcessNo
                 End If
@@ -1325,7 +1325,7 @@ Module Main
                 If CDbl(ProjectDatas.m_ProcessNo) = 10 Then
                     BinExt_ProcessNumber = "0"
                 ElseIf CDbl(ProjectDatas.m_ProcessNo) > 10 And CDbl(ProjectDatas.m_ProcessNo) <= 15 Then
-                    BinExt_ProcessNumber = Hex(ProjectDatas.m_ProcessNo - 1).ToString.ToUpper
+                    BinExt_ProcessNumber = Hex(ProjectDatas.m_ProcessNo - 1).ToUpper
                 Else
                     BinExt_ProcessNumber = ProjectDatas.m_ProcessNo
                 End If
@@ -1885,7 +1885,7 @@ Module Main
                 If CDbl(ProjectDatas.m_ProcessNo) = 10 Then
                     ProcessNumberHexSuffix = "0"
                 ElseIf CDbl(ProjectDatas.m_ProcessNo) > 10 And CDbl(ProjectDatas.m_ProcessNo) <= 15 Then
-                    ProcessNumberHexSuffix = Hex(ProjectDatas.m_ProcessNo - 1).ToString.ToUpper
+                    ProcessNumberHexSuffix = Hex(ProjectDatas.m_ProcessNo - 1).ToUpper
                 Else
                     ProcessNumberHexSuffix = ProjectDatas.m_ProcessNo
                 End If
@@ -1894,7 +1894,7 @@ Module Main
                 If CDbl(ProjectDatas.m_ProcessNo) = 10 Then
                     ProcessNumberHexSuffix = "10"
                 ElseIf CDbl(ProjectDatas.m_ProcessNo) > 10 And CDbl(ProjectDatas.m_ProcessNo) <= 15 Then
-                    ProcessNumberHexSuffix = "1" & Hex(ProjectDatas.m_ProcessNo - 1).ToString.ToUpper
+                    ProcessNumberHexSuffix = "1" & Hex(ProjectDatas.m_ProcessNo - 1).ToUpper
                 Else
                     ProcessNumberHexSuffix = "1" & ProjectDatas.m_ProcessNo
                 End If
@@ -1902,7 +1902,7 @@ Module Main
                 If CDbl(ProjectDatas.m_ProcessNo) = 10 Then
                     ProcessNumberHexSuffix = "0"
                 ElseIf CDbl(ProjectDatas.m_ProcessNo) > 10 And CDbl(ProjectDatas.m_ProcessNo) <= 15 Then
-                    ProcessNumberHexSuffix = Hex(ProjectDatas.m_ProcessNo - 1).ToString.ToUpper
+                    ProcessNumberHexSuffix = Hex(ProjectDatas.m_ProcessNo - 1).ToUpper
                 Else
                     ProcessNumberHexSuffix = ProjectDatas.m_ProcessNo
                 End If
