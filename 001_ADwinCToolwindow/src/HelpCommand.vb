@@ -91,7 +91,7 @@ Public NotInheritable Class HelpCommand
         textManager.GetActiveView(1, Nothing, textView)
         userData = TryCast(textView, IVsUserData)
         If userData Is Nothing Then
-            Call FensterHilfe_Aufrufen(131201)
+            Call FensterHilfe_Aufrufen(IDEStartHilfeSeite)
         Else
             Dim uniqueObjectHolder As Object = Nothing
             Dim wpfViewHostGuid As Guid = DefGuidList.guidIWpfTextViewHost
@@ -154,7 +154,7 @@ Public NotInheritable Class HelpCommand
                                                         Suchtext), _
                                New IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr(IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr.etyp.pString, _
                                                         message), _
-                               New IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr(131203)})
+                               New IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr(HilfeseiteMD5Ungueltig)})
     End Sub
 
     Public Sub Call_ProcessOptions_Help()
@@ -169,7 +169,7 @@ Public NotInheritable Class HelpCommand
     ''' </summary>
     Private Sub FensterHilfe_Aufrufen(ByVal ID As Integer)
         IPC_Help.IPC_Hilfe_Aufrufen(Helpfile, New IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr() _
-                             {New IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr(ID), New IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr(387072)})
+                             {New IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr(ID), New IPC_ADwinCHelp.IPC_ADwinCHelp.cAufr(StandardHilfeSeite)})
     End Sub
 
 

@@ -55,7 +55,7 @@ Class InfoBarService
         Dim shell As IVsShell = TryCast(_serviceProvider.GetService(GetType(SVsShell)), IVsShell)
         Dim oValue As Object = Nothing
         If Not shell Is Nothing Then
-            shell.GetProperty(-9080, oValue)
+            shell.GetProperty(__VSSPROPID7.VSSPROPID_MainWindowInfoBarHost, oValue)
 
             Dim host As IVsInfoBarHost = CType(oValue, IVsInfoBarHost)
             ' If no host is returned, nothing is shown.

@@ -497,7 +497,7 @@ Module MGlobal
 
     Public Function IsSolutionExplorerFocused() As Boolean
 
-        Dim sew As EnvDTE.Window = dte2.Windows.Item("{3AE79031-E1BC-11D0-8F78-00A0C9110057}")
+        Dim sew As EnvDTE.Window = dte2.Windows.Item(EnvDTE.Constants.vsWindowKindSolutionExplorer)
         ' True only when that window exists and is the active window.
         Return sew IsNot Nothing AndAlso sew.Equals(dte2.ActiveWindow)
     End Function

@@ -212,7 +212,7 @@ Partial Public Class ToolwindowControl : Inherits System.Windows.Controls.UserCo
             ' in BBooten_Click.
             ADwinTimer.Daten_Lesen(
                 myADwin.DeviceNumber,
-                If(Einstellungen.Processor = 0, ProcessorType.ProcessorTiCo40, ProcessorType.ProcessorTiCo80))
+                If(Einstellungen.Processor = cEinstellungen.eProcessor.T12, ProcessorType.ProcessorTiCo40, ProcessorType.ProcessorTiCo80))
 
         End If
 
@@ -407,7 +407,7 @@ Partial Public Class ToolwindowControl : Inherits System.Windows.Controls.UserCo
             Try
                 ' Exceptions thrown while starting the boot are reported here and polling is
                 ' stopped. The later outcome arrives through BootErgebnis.
-                ADwinBoot.Booten(myADwin.DeviceNumber, If(Einstellungen.Processor = 0, ProcessorType.ProcessorTiCo40, ProcessorType.ProcessorTiCo80))
+                ADwinBoot.Booten(myADwin.DeviceNumber, If(Einstellungen.Processor = cEinstellungen.eProcessor.T12, ProcessorType.ProcessorTiCo40, ProcessorType.ProcessorTiCo80))
             Catch ex As Exception
                 ADwinFehlermeldung(ex, "Boot")
                 Timer_an = False

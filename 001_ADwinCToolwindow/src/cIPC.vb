@@ -9,7 +9,7 @@ Public Class cIPC
     ''' <summary>
     ''' Stays at enum value 0 in this class and is sent with every Hilfe_Aufrufen call.
     ''' </summary>
-    Private IPC_Compiler As IPC_ADwinCHelp.IPC_ADwinCHelp.eADwinCompiler = CType(0, IPC_ADwinCHelp.IPC_ADwinCHelp.eADwinCompiler)
+    Private IPC_Compiler As IPC_ADwinCHelp.IPC_ADwinCHelp.eADwinCompiler = IPC_ADwinCHelp.IPC_ADwinCHelp.eADwinCompiler.ADwinC
     Private IPC_ID As String = ""
     Public IPC_version_Server As String
     Private WithEvents IPC_ADwin_Server As New IPC_ADwinC.IPC_ADwinC

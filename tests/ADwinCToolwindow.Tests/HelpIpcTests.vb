@@ -29,8 +29,8 @@ Public Class HelpIpcTests
         MGlobal.pathADwinC = Checkout.Datei("stubs/InstallRoot/ADwinC")
         Dim Datei As String = Path.Combine(MGlobal.pathADwinC, "ADwinC_eng.chm")
         Dim Aufrufe = Task.Run(Sub()
-                                   IPC.IPC_Hilfe_Aufrufen(Datei, {New cAufr(131201), New cAufr(387072)})
-                                   IPC.IPC_Hilfe_Aufrufen(Datei, {New cAufr(cAufr.etyp.pString, "Sleep"), New cAufr(cAufr.etyp.pString, "Sleep"), New cAufr(131203)})
+                                   IPC.IPC_Hilfe_Aufrufen(Datei, {New cAufr(MGlobal.IDEStartHilfeSeite), New cAufr(MGlobal.StandardHilfeSeite)})
+                                   IPC.IPC_Hilfe_Aufrufen(Datei, {New cAufr(cAufr.etyp.pString, "Sleep"), New cAufr(cAufr.etyp.pString, "Sleep"), New cAufr(MGlobal.HilfeseiteMD5Ungueltig)})
                                End Sub)
         Try
             Assert.True(Aufrufe.Wait(60000))
