@@ -377,7 +377,7 @@ Partial Public Class ucBrowser
     
 #End Region
 
-    Private Sub ToolStripButton2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBPrint.Click
+    Private Sub TSBPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBPrint.Click
         Me.aktueller_Webbrowser.ShowPrintDialog()
     End Sub
 

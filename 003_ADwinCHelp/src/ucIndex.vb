@@ -61,11 +61,11 @@ Public Class ucIndex
             If P > 0 Then Eintrag = Eintrag.Substring(0, P)
 
             For Each O As Object In LB.Items
-                Dim S3 As classHilfeInfo.cInfos.cIndexInfo = CType(O, classHilfeInfo.cInfos.cIndexInfo)
+                Dim I As classHilfeInfo.cInfos.cIndexInfo = CType(O, classHilfeInfo.cInfos.cIndexInfo)
 
                 ' The first entry whose text matches exactly, ignoring case, wins.
-                If S3.ToString().ToUpper() = Eintrag.ToUpper().Trim Then
-                    LB.SelectedItem = S3
+                If I.ToString().ToUpper() = Eintrag.ToUpper().Trim Then
+                    LB.SelectedItem = I
                     ''Sorgen, daß der füher Eintrag auch sichtbar wird
                     Dim z As Integer = LB.SelectedIndex - 5
                     If z < 0 Then z = 0
@@ -83,11 +83,11 @@ Public Class ucIndex
         If TBSuche.Text.Trim <> "" Then
 
             For Each O As Object In Me.LB.Items
-                Dim S3 As classHilfeInfo.cInfos.cIndexInfo = CType(O, classHilfeInfo.cInfos.cIndexInfo)
-                If S3.ToString.ToUpper.StartsWith(Text.Trim.ToUpper) Then
+                Dim I As classHilfeInfo.cInfos.cIndexInfo = CType(O, classHilfeInfo.cInfos.cIndexInfo)
+                If I.ToString.ToUpper.StartsWith(Text.Trim.ToUpper) Then
                     ' Setting the selection raises SelectedIndexChanged, so each matching
                     ' keystroke also opens that entry.
-                    Me.LB.SelectedItem = S3
+                    Me.LB.SelectedItem = I
                     ''Sorgen, daß der füher Eintrag auch sichtbar wird
                     Dim z As Integer = LB.SelectedIndex - 5
                     If z < 0 Then z = 0
