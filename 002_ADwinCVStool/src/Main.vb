@@ -1271,7 +1271,7 @@ Module Main
 
     Private Sub Makefile_WriteMakros(ByVal strBuilder As StringBuilder, ByVal MakefileDatas As cMakefileDatas, ByVal ProjectDatas As cProjectDatas, ByVal xmlSettings As cADwinXmlSettings)
         Dim ProcessNumberHexSuffix As String = Nothing
-        Dim suffix As String = Nothing
+        Dim LinkerDatas As String = Nothing
         Dim BinExt_ProcessNumber As String = Nothing
 
         ' The first m_C_Datas.Count entries of m_List_DataPathsForLinker are the objects compiled
@@ -1282,15 +1282,15 @@ Module Main
         For i = 0 To MakefileDatas.m_List_DataPathsForLinker.Count - 1
             If Not i > MakefileDatas.m_C_Datas.Count - 1 Then
                 If i < MakefileDatas.m_List_DataPathsForLinker.Count - 1 Then
-                    suffix = String.Concat(suffix, """$(BUILD_DIR)", MakefileDatas.m_List_DataPathsForLinker.Item(i).Remove(0, MakefileDatas.m_List_DataPathsForLinker.Item(i).LastIndexOfAny("\/")), """ ")
+                    LinkerDatas = String.Concat(LinkerDatas, """$(BUILD_DIR)", MakefileDatas.m_List_DataPathsForLinker.Item(i).Remove(0, MakefileDatas.m_List_DataPathsForLinker.Item(i).LastIndexOfAny("\/")), """ ")
                 Else
-                    suffix = String.Concat(suffix, """$(BUILD_DIR)", MakefileDatas.m_List_DataPathsForLinker.Item(i).Remove(0, MakefileDatas.m_List_DataPathsForLinker.Item(i).LastIndexOfAny("\/")), """")
+                    LinkerDatas = String.Concat(LinkerDatas, """$(BUILD_DIR)", MakefileDatas.m_List_DataPathsForLinker.Item(i).Remove(0, MakefileDatas.m_List_DataPathsForLinker.Item(i).LastIndexOfAny("\/")), """")
                 End If
             Else
                 If i < MakefileDatas.m_List_DataPathsForLinker.Count - 1 Then
-                    suffix = String.Concat(suffix, """", MakefileDatas.m_List_DataPathsForLinker.Item(i), """ ")
+                    LinkerDatas = String.Concat(LinkerDatas, """", MakefileDatas.m_List_DataPathsForLinker.Item(i), """ ")
                 Else
-                    suffix = String.Concat(suffix, """", MakefileDatas.m_List_DataPathsForLinker.Item(i), """")
+                    LinkerDatas = String.Concat(LinkerDatas, """", MakefileDatas.m_List_DataPathsForLinker.Item(i), """")
                 End If
             End If
         Next
@@ -1373,7 +1373,7 @@ Module Main
 
         strBuilder.AppendLine("VC_INCLUDE_PATHS = " & MakefileDatas.m_Userdefined_VcIncludes)
 
-        strBuilder.AppendLine("LINKER_DATAS = " & suffix)
+        strBuilder.AppendLine("LINKER_DATAS = " & LinkerDatas)
         strBuilder.AppendLine("")
     End Sub
 
