@@ -77,9 +77,9 @@ Public Class ucSuche
 
 
     Private Sub TBSuche_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles TBSuche.KeyDown
-        ' The search runs only on key value 13, not on every keystroke. Empty input leaves the
+        ' The search runs only on Enter, not on every keystroke. Empty input leaves the
         ' previous results in place.
-        If e.KeyValue = 13 Then
+        If e.KeyValue = Keys.Enter Then
             Dim SearchString As String = TBSuche.Text.Trim
             If Not SearchString = "" Then
                 Suchen(SearchString)
