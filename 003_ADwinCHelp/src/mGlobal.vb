@@ -50,8 +50,7 @@ Module mGlobal
         Dim PStart As Integer = S.IndexOf("::/")
         Dim Pend As Integer = S.IndexOf(".htm")
         If PStart > 0 And Pend > 0 Then
-            Dim s2 As String = S.Substring(PStart + 3, Pend - PStart + 1)
-            Return s2
+            Return S.Substring(PStart + 3, Pend - PStart + 1)
         Else
             Return ""
         End If
