@@ -86,8 +86,7 @@ Partial Public Class twOutputControl
         cbInterval.Items.Add(2000)
         cbInterval.Items.Add(1000)
         cbInterval.Items.Add(500)
-        ' This adds a 250 ms entry; it only shares the value of maxNumberLogs.
-        cbInterval.Items.Add(maxNumberLogs)
+        cbInterval.Items.Add(250)
         cbInterval.Items.Add(100)
         ' Index 1 makes 1000 ms the default polling interval.
         cbInterval.SelectedIndex = 1
