@@ -1,4 +1,3 @@
-Imports System.Version
 Imports System.Reflection
 Public Class fInfo
 
@@ -17,8 +16,7 @@ Public Class fInfo
         ' then keeps "ADwinC_VStool:#" with an empty second column.
         Try
             Dim myFile As String = System.IO.Path.Combine(pathADwinC, "ADwinCVStool.exe")
-            Dim XX As String = GetFileVersionInfo(myFile).ToString
-            lblADwinC_VStool.Text += XX
+            lblADwinC_VStool.Text += GetFileVersionInfo(myFile).ToString
         Catch ex As Exception
         End Try
     End Sub

@@ -28,8 +28,7 @@ Public Class ucChannelOutput
     End Function
 
     Public Sub SetLines(ByVal lines() As String)
-        Dim line As String = String.Join(Environment.NewLine, lines)
-        tbOutput.Text = line
+        tbOutput.Text = String.Join(Environment.NewLine, lines)
     End Sub
 
     ''' <summary>
