@@ -8,7 +8,7 @@ Public Class FPinbelegung
     ''' <summary>
     ''' Closing by the user only hides the form, so the reused instance stays valid.
     ''' </summary>
-    Private Sub FHilfe_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub FPinbelegung_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.UserClosing Then
             e.Cancel = True
             Me.Hide()
