@@ -23,14 +23,14 @@ Public Class FProcessConfig
 
             dte2 = CType(Package.GetGlobalService(GetType(DTE)), DTE2)
 
-            Dim myADwinProjects As Solution = dte2.Solution
+            Dim mySolution As Solution = dte2.Solution
 
-            lblProjektmappe.Text = Path.GetFileNameWithoutExtension(myADwinProjects.FullName)
+            lblProjektmappe.Text = Path.GetFileNameWithoutExtension(mySolution.FullName)
 
             ADwinProjects.Items.Clear()
             Dim ProjektList As New List(Of Project)
 
-            For Each p As Project In myADwinProjects.Projects
+            For Each p As Project In mySolution.Projects
                 Dim fehler As String = ""
                 If isAdwinProject(p) Then
                     p.Save()
