@@ -140,8 +140,7 @@ Public Class cEinstellungen
         If DeviceNo = -1 Or DoNotAccessTheDevice = True Then
             Return ""
         Else
-            Dim s As String = DeviceNo.ToString("X")
-            Return s & " Hex"
+            Return DeviceNo.ToString("X") & " Hex"
         End If
     End Function
     Function Info_als_text() As String
