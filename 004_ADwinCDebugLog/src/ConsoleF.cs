@@ -386,9 +386,9 @@ namespace ADwinC_DebugLog
                     sWait.SpinOnce();
                 }
 
-                // The flag stays set until a task finds no stretch queued, so each task is
-                // waited for before the next pass starts another.
-                Task.Run(() => InterpretPrintData()).Wait();
+                // The flag stays set until a pass finds no stretch queued, so the passes run one
+                // after another on this worker.
+                InterpretPrintData();
             }
         }
 
